@@ -1,0 +1,516 @@
+Option Strict Off
+Option Explicit On
+
+Partial Public Class XYChartNETCtl
+	Inherits System.Windows.Forms.UserControl
+
+#Region "Events"
+#End Region
+
+#Region "Form Variables/Constants"
+
+#Region "Define scroll bar factors to handle doubles"
+    ''' <summary>
+    ''' Scrollbar units across a scale's full absolute range, small enough for the Integer scrollbar
+    ''' properties.
+    ''' </summary>
+    Private Const cSCROLLBARFACTOR As Double = 1000000000 'for 9 significant decimal places
+    ''' <summary>
+    ''' Integer.MaxValue, the upper bound for SmallChange.
+    ''' </summary>
+    Private Const cINTEGER As Integer = 2147483647 'Integer
+#End Region
+
+#End Region
+
+#Region "Sub-components"
+#End Region
+
+#Region "SetScalesWithNewMinMax"
+    ''' <summary>
+    ''' Pushes MinX/MaxX and MinY/MaxY into every scale, then sets the scrollbar range, position and
+    ''' steps from the result and redraws. gstrErrLastAction records the current step for the error
+    ''' log.
+    ''' </summary>
+    Private Sub SetScalesWithNewMinMax()
+        Dim intX As Integer
+        Dim dblDataWindow As Double
+        Dim dblAbsDataWindow As Double
+        Dim dblDisplayRange As Double
+        Dim dblScale As Double
+        Dim intYStack As Integer
+
+        'Regenerate scales with new min/max values
+        For intX = 0 To (m_NumXScales - 1)
+            typXScale(intX).Properties.dMin = MinX(intX)
+            typXScale(intX).Properties.dMax = MaxX(intX)
+            GenerateXScale(intX)
+        Next intX
+
+        For intX = 0 To (m_NumYScales - 1)
+            typYScale(intX).Properties.dMin = MinY(intX)
+            typYScale(intX).Properties.dMax = MaxY(intX)
+            GenerateYScale(intX)
+        Next intX
+
+        'Setup horizontal scroll bar properties
+        gstrErrLastAction = "Get current min/max"
+        ' Read back from the generated scale, which decides the window actually shown. The
+        ' scrollbar is placed from these values, not from the ones passed in.
+        MinX(0) = typXScale(0).Results.dAbsMin
+        MaxX(0) = typXScale(0).Results.dAbsMax
+        dblScale = typXScale(0).Results.dScale
+        gstrErrLastAction = "Set HS scroll properties"
+        If XLogScale(0) = True Then
+            dblDataWindow = (Math.Log10(MaxX(0)) - Math.Log10(MinX(0)))
+            dblAbsDataWindow = (Math.Log10(AbsMaxX(0)) - Math.Log10(AbsMinX(0)))
+        Else
+            dblDataWindow = (MaxX(0) - MinX(0))
+            dblAbsDataWindow = (AbsMaxX(0) - AbsMinX(0))
+        End If
+        ' HScrollChange does nothing while this is True, so the assignments below do not feed back
+        ' into MinX/MaxX. It is cleared right after the block.
+        bManualSetScrollValue = True
+        With HScroll1
+            .Minimum = 0
+            ' The whole absolute range is mapped onto 0..cSCROLLBARFACTOR scrollbar units, and
+            ' Maximum first holds only the travel, which is the part of the range off screen.
+            ' Example: absolute 0..100 with 20..45 visible gives 75/100*1e9 = 750,000,000. The
+            ' absolute range must be non-zero, and both ends must be positive on a log scale.
+            .Maximum = ((dblAbsDataWindow - dblDataWindow) * cSCROLLBARFACTOR) / dblAbsDataWindow 
+            If XLogScale(0) = True Then
+                If XInvertScale(0) = True Then
+                    ' Value is the offset of the visible window from the start of the scale,
+                    ' measured from AbsMax when inverted. In the example, 20/100*1e9 =
+                    ' 200,000,000. It is set before Maximum is widened, and the offset never
+                    ' exceeds the travel, so it stays in range.
+                    .Value = ((Math.Log10(AbsMaxX(0)) - Math.Log10(MaxX(0))) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                Else
+                    .Value = ((Math.Log10(MinX(0)) - Math.Log10(AbsMinX(0))) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                End If
+            Else
+                If XInvertScale(0) = True Then
+                    .Value = ((AbsMaxX(0) - MaxX(0)) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                Else
+                    .Value = ((MinX(0) - AbsMinX(0)) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                End If
+            End If
+
+            ' Thumb size in scrollbar units. Maximum grows by the same amount because a WinForms
+            ' scrollbar only reaches Maximum - LargeChange + 1. In the example, 25/100*1e9 =
+            ' 250,000,000, so Maximum becomes 1,000,000,000.
+            dblDisplayRange = (dblDataWindow * cSCROLLBARFACTOR) / dblAbsDataWindow
+            ' Below one unit, one unit is used so the thumb and page step never round to zero.
+            If dblDisplayRange < 1 Then
+                .Maximum += 1
+                .LargeChange = 1
+            Else
+                .Maximum += dblDisplayRange
+                .LargeChange = dblDisplayRange
+            End If
+
+            If XLogScale(0) = True Then
+                ' On a log scale one small step is a tenth of the visible window. On a linear
+                ' scale it is one scale step converted into scrollbar units.
+                dblScale = dblDisplayRange / 10
+            Else
+                dblScale = (dblScale * cSCROLLBARFACTOR) / dblAbsDataWindow
+            End If
+            ' SmallChange is an Integer, so the step is held between 1 and cINTEGER. A very small
+            ' absolute range can push it past the upper bound.
+            If dblScale < 1 Then
+                .SmallChange = 1
+            Else
+                If dblScale > cINTEGER Then
+                    .SmallChange = cINTEGER
+                Else
+                    .SmallChange = dblScale
+                End If
+            End If
+        End With
+        bManualSetScrollValue = False
+
+        If m_YStacking = True Then
+            For intX = 0 To (m_NumYStacks - 1)
+                gstrErrLastAction = "Set VS scroll properties for graph " & CStr(intX)
+                ' Only the first Y scale of each stack drives that stack's scrollbar, and
+                ' VScrollArray is indexed by stack.
+                intYStack = ArrYStackYScaleStart(intX)
+
+                ' Setup vertical scroll bar properties
+                gstrErrLastAction = "Get current min/max"
+                MinY(intYStack) = typYScale(intYStack).Results.dAbsMin
+                MaxY(intYStack) = typYScale(intYStack).Results.dAbsMax
+                dblScale = typYScale(intYStack).Results.dScale
+                If YLogScale(intYStack) = True Then
+                    dblDataWindow = (Math.Log10(MaxY(intYStack)) - Math.Log10(MinY(intYStack)))
+                    dblAbsDataWindow = (Math.Log10(AbsMaxY(intYStack)) - Math.Log10(AbsMinY(intYStack)))
+                Else
+                    dblDataWindow = (MaxY(intYStack) - MinY(intYStack))
+                    dblAbsDataWindow = (AbsMaxY(intYStack) - AbsMinY(intYStack))
+                End If
+                bManualSetScrollValue = True
+                With VScrollArray(intX)
+                    .Minimum = 0
+                    .Maximum = ((dblAbsDataWindow - dblDataWindow) * cSCROLLBARFACTOR) / dblAbsDataWindow
+
+                    If YLogScale(intYStack) = True Then
+                        If YInvertScale(intYStack) = True Then
+                            .Value = ((Math.Log10(MinY(intYStack)) - Math.Log10(AbsMinY(intYStack))) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                        Else
+                            ' A vertical scrollbar's value grows downward, so without inversion
+                            ' the offset is measured from AbsMaxY at the top of the axis, the
+                            ' reverse of the horizontal bar.
+                            .Value = ((Math.Log10(AbsMaxY(intYStack)) - Math.Log10(MaxY(intYStack))) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                        End If
+                    Else
+                        If YInvertScale(intYStack) = True Then
+                            .Value = ((MinY(intYStack) - AbsMinY(intYStack)) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                        Else
+                            .Value = ((AbsMaxY(intYStack) - MaxY(intYStack)) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                        End If
+                    End If
+
+                    dblDisplayRange = (dblDataWindow * cSCROLLBARFACTOR) / dblAbsDataWindow
+                    If dblDisplayRange < 1 Then
+                        .Maximum += 1
+                        .LargeChange = 1
+                    Else
+                        .Maximum += dblDisplayRange
+                        .LargeChange = dblDisplayRange
+                    End If
+                    If YLogScale(intYStack) = True Then
+                        dblScale = dblDisplayRange / 10
+                    Else
+                        dblScale = (dblScale * cSCROLLBARFACTOR) / dblAbsDataWindow
+                    End If
+                    If dblScale < 1 Then
+                        .SmallChange = 1
+                    Else
+                        If dblScale > cINTEGER Then
+                            .SmallChange = cINTEGER
+                        Else
+                            .SmallChange = dblScale
+                        End If
+                    End If
+                End With
+                bManualSetScrollValue = False
+            Next intX
+        Else
+            'Setup vertical scroll bar properties
+            gstrErrLastAction = "Get current min/max"
+            MinY(0) = typYScale(0).Results.dAbsMin
+            MaxY(0) = typYScale(0).Results.dAbsMax
+            dblScale = typYScale(0).Results.dScale
+            If YLogScale(0) = True Then
+                dblDataWindow = (Math.Log10(MaxY(0)) - Math.Log10(MinY(0)))
+                dblAbsDataWindow = (Math.Log10(AbsMaxY(0)) - Math.Log10(AbsMinY(0)))
+            Else
+                dblDataWindow = (MaxY(0) - MinY(0))
+                dblAbsDataWindow = (AbsMaxY(0) - AbsMinY(0))
+            End If
+            bManualSetScrollValue = True
+            With VScrollArray(0)
+                .Minimum = 0
+                .Maximum = ((dblAbsDataWindow - dblDataWindow) * cSCROLLBARFACTOR) / dblAbsDataWindow 
+                If YLogScale(0) = True Then
+                    If YInvertScale(0) = True Then
+                        .Value = ((Math.Log10(MinY(0)) - Math.Log10(AbsMinY(0))) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                    Else
+                        .Value = ((Math.Log10(AbsMaxY(0)) - Math.Log10(MaxY(0))) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                    End If
+                Else
+                    If YInvertScale(0) = True Then
+                        .Value = ((MinY(0) - AbsMinY(0)) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                    Else
+                        .Value = ((AbsMaxY(0) - MaxY(0)) * cSCROLLBARFACTOR) / dblAbsDataWindow
+                    End If
+                End If
+
+                dblDisplayRange = (dblDataWindow * cSCROLLBARFACTOR) / dblAbsDataWindow
+                If dblDisplayRange < 1 Then
+                    .Maximum += 1
+                    .LargeChange = 1
+                Else
+                    .Maximum += dblDisplayRange
+                    .LargeChange = dblDisplayRange
+                End If
+                If YLogScale(0) = True Then
+                    dblScale = dblDisplayRange / 10
+                Else
+                    dblScale = (dblScale * cSCROLLBARFACTOR) / dblAbsDataWindow
+                End If
+                If dblScale < 1 Then
+                    .SmallChange = 1
+                Else
+                    If dblScale > cINTEGER Then
+                        .SmallChange = cINTEGER
+                    Else
+                        .SmallChange = dblScale
+                    End If
+                End If
+            End With
+            bManualSetScrollValue = False
+        End If
+        ' All visibility changes go through one layout pass. PosSizeObjects runs afterwards so it
+        ' sizes the plot for the bars finally shown.
+        Me.SuspendLayout()
+        bHorizScrollbarEnabled = True
+        bVertScrollbarEnabled = True
+        If m_Scrollbars.HorizontalVisible = True Then
+            HScroll1.Visible = True
+        Else
+            HScroll1.Visible = False
+        End If
+        For intX = 0 To (VScrollArray.Count - 1) 'Fix for getting an exception error when the DataBinding property is set
+            VScrollArray(intX).Visible = False
+        Next
+        If m_Scrollbars.VerticalVisible = True Then
+            If m_YStacking = True Then
+                'Loop through YStack array and display scroll bars
+                For intX = 0 To (m_NumYStacks - 1)
+                    If m_YStack(intX).Visible = True Then
+                        VScrollArray(intX).Visible = True
+                    End If
+                Next intX
+            Else
+                ' Without stacking only the first vertical scrollbar is used.
+                VScrollArray(0).Visible = True
+            End If
+        End If
+        Me.ResumeLayout()
+        m_Toolbar.Buttons.PanEnabled = True
+
+        PosSizeObjects()
+
+        Call GenerateChart()
+
+        ' Raised after the chart is regenerated, so handlers see the new ranges.
+        RaiseEvent ZoomInComplete()
+	End Sub
+#End Region
+
+#Region "HScrollChange"
+    ''' <summary>
+    ''' Turns the horizontal scrollbar position into new min/max values for every X scale, keeping
+    ''' each scale's window width, and redraws. Scale 0 follows the scrollbar and the others follow
+    ''' scale 0 proportionally.
+    ''' </summary>
+    Private Sub HScrollChange()
+        Dim dblScale As Double
+        Dim dblAbsDataWindow As Double
+        Dim dblDataWindow As Double
+        Dim dblPercentLeft As Double
+        Dim intX As Integer
+        Dim intNumScales As Integer
+
+        Try
+            ' Changes made while SetScalesWithNewMinMax positions the bar are ignored here.
+            If bManualSetScrollValue = False Then
+                gstrErrLastAction = ""
+                intNumScales = (m_NumXScales - 1)
+                'Calculate new max/min values
+                gstrErrLastAction = "Get current min/max"
+                ' Starts from the windows the scales currently show. The log bounds give the
+                ' window width on log scales.
+                For intX = 0 To intNumScales
+                    MinX(intX) = typXScale(intX).Results.dAbsMin
+                    MaxX(intX) = typXScale(intX).Results.dAbsMax
+                    MinLogX(intX) = typXScale(intX).Results.dLogAbsMin
+                    MaxLogX(intX) = typXScale(intX).Results.dLogAbsMax
+                Next intX
+
+                gstrErrLastAction = "Set min and max X"
+                With HScroll1
+                    ' At either end the window is pinned exactly to that end of every scale rather
+                    ' than computed from Value, whatever the rounding of Value.
+                    If .Value = 0 Then
+                        For intX = 0 To intNumScales
+                            gstrErrLastAction = "(At min) Set min and max X for index " & CStr(intX)
+                            If XLogScale(intX) = True Then
+                                dblDataWindow = (MaxLogX(intX) - MinLogX(intX))
+                                If XInvertScale(intX) = True Then
+                                    MaxX(intX) = AbsMaxX(intX)
+                                    MinX(intX) = 10 ^ (Math.Log10(MaxX(intX)) - dblDataWindow)
+                                Else
+                                    MinX(intX) = AbsMinX(intX)
+                                    MaxX(intX) = 10 ^ (Math.Log10(MinX(intX)) + dblDataWindow)
+                                End If
+                            Else
+                                dblDataWindow = (MaxX(intX) - MinX(intX))
+                                If XInvertScale(intX) = True Then
+                                    MaxX(intX) = AbsMaxX(intX)
+                                    MinX(intX) = (MaxX(intX) - dblDataWindow)
+                                Else
+                                    MinX(intX) = AbsMinX(intX)
+                                    MaxX(intX) = (MinX(intX) + dblDataWindow)
+                                End If
+                            End If
+                        Next intX
+                    ElseIf .Value = .Maximum Then
+                        For intX = 0 To intNumScales
+                            gstrErrLastAction = "(At max) Set min and max X for index " & CStr(intX)
+                            If XLogScale(intX) = True Then
+                                dblDataWindow = (MaxLogX(intX) - MinLogX(intX))
+                                If XInvertScale(intX) = True Then
+                                    MinX(intX) = AbsMinX(intX)
+                                    MaxX(intX) = 10 ^ (Math.Log10(MinX(intX)) + dblDataWindow)
+                                Else
+                                    MaxX(intX) = AbsMaxX(intX)
+                                    MinX(intX) = 10 ^ (Math.Log10(MaxX(intX)) - dblDataWindow)
+                                End If
+                            Else
+                                dblDataWindow = (MaxX(intX) - MinX(intX))
+                                If XInvertScale(intX) = True Then
+                                    MinX(intX) = AbsMinX(intX)
+                                    MaxX(intX) = (MinX(intX) + dblDataWindow)
+                                Else
+                                    MaxX(intX) = AbsMaxX(intX)
+                                    MinX(intX) = (MaxX(intX) - dblDataWindow)
+                                End If
+                            End If
+                        Next intX
+                    Else
+                        gstrErrLastAction = "Set min and max X for index 0"
+                        If XLogScale(0) = True Then
+                            dblAbsDataWindow = (Math.Log10(AbsMaxX(0)) - Math.Log10(AbsMinX(0)))
+                            dblDataWindow = (MaxLogX(0) - MinLogX(0))
+                            If XInvertScale(0) = True Then
+                                ' Reverse of the mapping in SetScalesWithNewMinMax:
+                                ' Value/cSCROLLBARFACTOR is the fraction of the absolute range
+                                ' before the window.
+                                MaxX(0) = 10 ^ (Math.Log10(AbsMaxX(0)) - ((.Value / cSCROLLBARFACTOR) * dblAbsDataWindow))
+                                MinX(0) = 10 ^ (Math.Log10(MaxX(0)) - dblDataWindow)
+                            Else
+                                MinX(0) = 10 ^ (((.Value / cSCROLLBARFACTOR) * dblAbsDataWindow) + Math.Log10(AbsMinX(0)))
+                                MaxX(0) = 10 ^ (Math.Log10(MinX(0)) + dblDataWindow)
+                            End If
+
+                            ' Pulls the window back inside the absolute range while keeping its
+                            ' width. Only one side is corrected, so a window wider than the range
+                            ' ends at AbsMax and overhangs the low end.
+                            If MaxX(0) > AbsMaxX(0) Then
+                                MaxX(0) = AbsMaxX(0)
+                                MinX(0) = 10 ^ (Math.Log10(MaxX(0)) - dblDataWindow)
+                            ElseIf MinX(0) < AbsMinX(0) Then
+                                MinX(0) = AbsMinX(0)
+                                MaxX(0) = 10 ^ (Math.Log10(MinX(0)) + dblDataWindow)
+                            End If
+                            If XInvertScale(0) = True Then
+                                ' Fraction of the absolute range past the displayed right edge:
+                                ' above MaxX, or below MinX when inverted. The other scales use it
+                                ' so all right edges line up. Example: 0..100 showing 60..80 gives
+                                ' 0.2, and a scale of 0..1000 with a width of 300 then shows
+                                ' 500..800.
+                                dblPercentLeft = (Math.Log10(MinX(0)) - Math.Log10(AbsMinX(0))) / dblAbsDataWindow
+                            Else
+                                dblPercentLeft = (Math.Log10(AbsMaxX(0)) - Math.Log10(MaxX(0))) / dblAbsDataWindow
+                            End If
+                        Else
+                            dblAbsDataWindow = (AbsMaxX(0) - AbsMinX(0))
+                            dblDataWindow = (MaxX(0) - MinX(0))
+                            If XInvertScale(0) = True Then
+                                MaxX(0) = (AbsMaxX(0) - ((.Value / cSCROLLBARFACTOR) * dblAbsDataWindow))
+                                MinX(0) = (MaxX(0) - dblDataWindow)
+                            Else
+                                MinX(0) = ((.Value / cSCROLLBARFACTOR) * dblAbsDataWindow + AbsMinX(0))
+                                MaxX(0) = (MinX(0) + dblDataWindow)
+                            End If
+
+                            If MaxX(0) > AbsMaxX(0) Then
+                                MaxX(0) = AbsMaxX(0)
+                                MinX(0) = (MaxX(0) - dblDataWindow)
+                            ElseIf MinX(0) < AbsMinX(0) Then
+                                MinX(0) = AbsMinX(0)
+                                MaxX(0) = (MinX(0) + dblDataWindow)
+                            End If
+                            If XInvertScale(0) = True Then
+                                dblPercentLeft = (MinX(0) - AbsMinX(0)) / dblAbsDataWindow
+                            Else
+                                dblPercentLeft = (AbsMaxX(0) - MaxX(0)) / dblAbsDataWindow
+                            End If
+                        End If
+                        ' Scale 0 is already set above, so this loop starts at 1.
+                        For intX = 1 To intNumScales
+                            gstrErrLastAction = "Set min and max X for index " & CStr(intX)
+                            ' The skip needs both bounds to equal 0.1 exactly, and that scale
+                            ' keeps the MinX/MaxX read above.
+                            If AbsMaxX(intX) = AbsMinX(intX) And AbsMinX(intX) = 0.1 Then
+                                'skip this as it's a non-time axis
+                            Else
+                                If XLogScale(intX) = True Then
+                                    dblDataWindow = (MaxLogX(intX) - MinLogX(intX))
+                                    If XInvertScale(intX) = True Then
+                                        MinX(intX) = 10 ^ (dblPercentLeft * (Math.Log10(AbsMaxX(intX)) - Math.Log10(AbsMinX(intX))) + Math.Log10(AbsMinX(intX)))
+                                        MaxX(intX) = 10 ^ (Math.Log10(MinX(intX)) + dblDataWindow)
+                                    Else
+                                        MaxX(intX) = 10 ^ (Math.Log10(AbsMaxX(intX)) - (dblPercentLeft * (Math.Log10(AbsMaxX(intX)) - Math.Log10(AbsMinX(intX)))))
+                                        MinX(intX) = 10 ^ (Math.Log10(MaxX(intX)) - dblDataWindow)
+                                    End If
+                                    If MaxX(intX) > AbsMaxX(intX) Then
+                                        MaxX(intX) = AbsMaxX(intX)
+                                        MinX(intX) = 10 ^ (Math.Log10(MaxX(intX)) - dblDataWindow)
+                                    ElseIf MinX(intX) < AbsMinX(intX) Then
+                                        MinX(intX) = AbsMinX(intX)
+                                        MaxX(intX) = 10 ^ (Math.Log10(MinX(intX)) + dblDataWindow)
+                                    End If
+                                Else
+                                    dblDataWindow = (MaxX(intX) - MinX(intX))
+                                    If XInvertScale(intX) = True Then
+                                        MinX(intX) = ((dblPercentLeft * (AbsMaxX(intX) - AbsMinX(intX))) + AbsMinX(intX))
+                                        MaxX(intX) = (MinX(intX) + dblDataWindow)
+                                    Else
+                                        MaxX(intX) = (AbsMaxX(intX) - (dblPercentLeft * (AbsMaxX(intX) - AbsMinX(intX))))
+                                        MinX(intX) = (MaxX(intX) - dblDataWindow)
+                                    End If
+
+                                    If MaxX(intX) > AbsMaxX(intX) Then
+                                        MaxX(intX) = AbsMaxX(intX)
+                                        MinX(intX) = (MaxX(intX) - dblDataWindow)
+                                    ElseIf MinX(intX) < AbsMinX(intX) Then
+                                        MinX(intX) = AbsMinX(intX)
+                                        MaxX(intX) = (MinX(intX) + dblDataWindow)
+                                    End If
+                                End If
+                            End If
+                        Next intX
+                    End If
+                End With
+
+                gstrErrLastAction = "Update min/max"
+
+                'Regenerate scale with new min/max values
+                For intX = 0 To intNumScales
+                    typXScale(intX).Properties.dMin = MinX(intX)
+                    typXScale(intX).Properties.dMax = MaxX(intX)
+                    ' bFreezeScale stays True through the redraw and is cleared only after
+                    ' RedrawGridsNPlot.
+                    typXScale(intX).Properties.bFreezeScale = True
+                    GenerateXScale(intX)
+                Next intX
+
+                ' bPlotScrolled is set only while crosshair selection is on.
+                If CrosshairsSelect = True Then
+                    bPlotScrolled = True
+                End If
+                RedrawGridsNPlot(RedrawGridNPlotOptions.optHScroll)
+
+                For intX = 0 To intNumScales
+                    typXScale(intX).Properties.bFreezeScale = False
+                Next intX
+                ' Raised only after a completed update. An exception skips it.
+                RaiseEvent XScroll()
+            End If
+        Catch ex As Exception
+            ' The exception is logged and swallowed. After the first one, gbPrevErrEncountered
+            ' stays True and is passed to later ErrHandling calls.
+            m_LogEvent.ErrHandling("HScrollChange", ex.Message, gstrErrLastAction, gbPrevErrEncountered)
+            If gbPrevErrEncountered = False Then
+                gbPrevErrEncountered = True
+            End If
+		End Try
+
+	End Sub
+#End Region
+
+End Class
