@@ -14,11 +14,9 @@ Partial Public Class XYChartNETCtl
     ''' Scrollbar units across a scale's full absolute range, small enough for the Integer scrollbar
     ''' properties.
     ''' </summary>
-    Private Const cSCROLLBARFACTOR As Double = 1000000000 'for 9 significant decimal places
     ''' <summary>
     ''' Integer.MaxValue, the upper bound for SmallChange.
     ''' </summary>
-    Private Const cINTEGER As Integer = 2147483647 'Integer
 #End Region
 
 #End Region

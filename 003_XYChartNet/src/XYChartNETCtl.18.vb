@@ -11,7 +11,6 @@ Partial Public Class XYChartNETCtl
     ''' Scroll values are read as the fraction Value / cSCROLLBARFACTOR of a scale's absolute range,
     ''' so the scrollbars are expected to span 0 to this value.
     ''' </summary>
-    Const cSCROLLBARFACTOR As Double = 1000000000
 
 
 #Region " LogEvent Properties"

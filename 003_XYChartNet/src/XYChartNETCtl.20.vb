@@ -254,8 +254,8 @@ Partial Public Class XYChartNETCtl
                 Return mvarLineWidth
             End Get
             Set(ByVal Value As WidthOptions)
-                ' Accepts woOnePoint through woFivePoints. BarBorderWidth checks the same range.
-                If Value < WidthOptions.woOnePoint Or Value > WidthOptions.woFivePoints Then
+                ' Accepts woOnePoint through woFivePoint. BarBorderWidth checks the same range.
+                If Value < WidthOptions.woOnePoint Or Value > WidthOptions.woFivePoint Then
                     m_LogEvent.ErrLogging("C_Profile.LineWidth", "Invalid input for Profile LineWidth.", EventLogEntryType.Error)
                     Exit Property
                 End If
@@ -549,8 +549,8 @@ Partial Public Class XYChartNETCtl
                 Return mvarChartFeatureType
             End Get
             Set(ByVal Value As ChartFeatureOptions)
-                ' Only cfNone through cfStair are stored.
-                If Value < ChartFeatureOptions.cfNone Or Value > ChartFeatureOptions.cfStair Then
+                ' Only cfNone through cfBar are stored.
+                If Value < ChartFeatureOptions.cfNone Or Value > ChartFeatureOptions.cfBar Then
                     m_LogEvent.ErrLogging("C_Profile.ChartFeatureType", "Invalid input for Profile ChartFeatureType.", EventLogEntryType.Error)
                     Exit Property
                 End If
@@ -595,7 +595,7 @@ Partial Public Class XYChartNETCtl
                 Return mvarBarBorderWidth
             End Get
             Set(ByVal Value As WidthOptions)
-                If Value < WidthOptions.woOnePoint Or Value > WidthOptions.woFivePoints Then
+                If Value < WidthOptions.woOnePoint Or Value > WidthOptions.woFivePoint Then
                     m_LogEvent.ErrLogging("C_Profile.BarBorderWidth", "Invalid input for Profile BarBorderWidth.", EventLogEntryType.Error)
                     Exit Property
                 End If

@@ -3,8 +3,6 @@ Imports XYChartNet.XYChartNETCtl
 Partial Public Class XYChartNETCtl
     Inherits System.Windows.Forms.UserControl
 
-    Private Property m_Toolbar As C_Toolbar
-    Private Property m_Scrollbars As C_Scrollbar
 
     'The following are used by other objects or the control
 

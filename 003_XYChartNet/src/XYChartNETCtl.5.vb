@@ -569,7 +569,7 @@ Partial Public Class XYChartNETCtl
                 End If
             End With
 
-            e.Graphics.DrawImage(gMemImage, iXMarg, iYMarg, nWidth, nHeight)
+            e.Graphics.DrawImage(gMemImage, CSng(iXMarg), CSng(iYMarg), CSng(nWidth), CSng(nHeight))
             ' The whole chart fits on one page.
             e.HasMorePages = False
         Catch excpt As Exception

@@ -13,7 +13,6 @@ Partial Public Class XYChartNETCtl
     Inherits System.Windows.Forms.UserControl
 #Region "Property Procedure Variables"
     'This region contains variables used for the "system" XYChartNETCtl properties
-    Private Const cMINMINORSCALE As Double = 0.0000000000001
 #End Region
 #Region "Private Control Variables"
 #Region "Generic Variables"

@@ -198,7 +198,7 @@ Partial Public Class XYChartNETCtl
     Private gMyStringFormat As System.Drawing.StringFormat
     Private gMyPen As System.Drawing.Pen
     Private gMyRectangle As System.Drawing.Rectangle
-    Private gMyClipRegion As System.Drawing.Rectangle
+    Private gMyClipRegion As System.Drawing.RectangleF
     Private gMySolidBrush As System.Drawing.SolidBrush
     Private gMyTrialSolidBrush As System.Drawing.SolidBrush
 
