@@ -205,6 +205,7 @@ Partial Public Class XYChartNETCtl
                     If m_Trend.Enable = True Or m_XAxis(i).Scale.FormatStyle = FormatStyles.fsDateTime Then
                         typXScale(lTempScaleIndex).Properties.dMin = AbsMinX(i)
                         typXScale(lTempScaleIndex).Properties.dMax = AbsMaxX(i)
+                        If m_Trend.Enable Then ApplyTrendWindow(typXScale(lTempScaleIndex).Properties)
                     Else
                         'Expand the limits of all axes other than the time axis by 5% to avoid having
                         'any of the data plotted on the absolute axes min and max.

@@ -430,9 +430,9 @@ Partial Public Class XYChartNETCtl
                 Return mvarMarkerStyle
             End Get
             Set(ByVal Value As MarkerStyleOptions)
-                ' The default msCircle has to stay within msSquare..msDiamond, or a reset to the
-                ' default would be rejected.
-                If Value < MarkerStyleOptions.msSquare Or Value > MarkerStyleOptions.msDiamond Then
+                ' Every style from msCircle to msTriangle is accepted, so a reset to the default
+                ' msCircle passes.
+                If Value < MarkerStyleOptions.msCircle Or Value > MarkerStyleOptions.msTriangle Then
                     m_LogEvent.ErrLogging("C_Profile.MarkerStyle", "Invalid input for MarkerStyle.", EventLogEntryType.Error)
                     Exit Property
                 End If
