@@ -229,6 +229,7 @@ Partial Public Class XYChartNETCtl
                     With m_XAxis(i).Scale
                         dMinVal = .ScaleManualMin
                         dMaxVal = .ScaleManualMax
+                        dScaleFactor = .ScaleFactor
                     End With
                     lTempScaleIndex = i
 
@@ -399,6 +400,7 @@ Partial Public Class XYChartNETCtl
                     With CType(m_YAxis(i).Scale, C_YScale)
                         dMinVal = .ScaleManualMin
                         dMaxVal = .ScaleManualMax
+                        dScaleFactor = .ScaleFactor
                     End With
                     lTempScaleIndex = i
 
