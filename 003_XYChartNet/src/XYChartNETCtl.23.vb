@@ -52,13 +52,13 @@ Partial Public Class XYChartNETCtl
     End Sub
 
     ' The scale arithmetic of the X and Y scales. The major step is dScaleInterval when set, the previous
-    ' step (dPrevScale) while the scale is frozen, else the smallest 1-2-5 step (for date-times under a day:
-    ' 1 s to 1 day in clock steps) that gives at most iNumMajDivs divisions. A scale that is not frozen is
-    ' widened to the enclosing major ticks (0.249..2.01 spans 0..2.5); a frozen one keeps its limits.
-    ' Linear: dMin/dMax are the first and last major tick, dScale the step. Log: the same in whole decades
-    ' (dLogScale), dLogMin/dLogMax the log10 of the first and last major tick, and dScale the minor step of
-    ' the first interval (1 for 1..10). xNumMajorTicks counts the major ticks; 0 for limits it cannot scale.
-    ' The pixel fields are left to the callers.
+    ' step (dPrevScale) while the scale is frozen, else the smallest step giving at most iNumMajDivs
+    ' divisions: 1-2-5 steps, clock steps (1 s to 1 day) for date-times under a day, whole decades for
+    ' logs. A scale that is not frozen is widened to the enclosing major ticks (0.249..2.01 spans
+    ' 0..2.5); a frozen one keeps its limits. Linear: dMin/dMax are the first and last major tick, dScale
+    ' the step. Log: the same in decades (dLogScale), dLogMin/dLogMax the log10 of the first and last
+    ' major tick, and dScale the minor step of the first interval (1 for 1..10). xNumMajorTicks counts
+    ' the major ticks; 0 for limits it cannot scale. The pixel fields are left to the callers.
     Private Function fnGraphScale(ByVal bLog As Boolean, ByVal bDateTime As Boolean, ByVal bFreezeScale As Boolean, _
         ByVal dPrevScale As Double, ByVal dMin As Double, ByVal dMax As Double, ByVal dScaleInterval As Double, _
         ByVal iNumMajDivs As Integer) As typSCALERESULTS
@@ -75,13 +75,15 @@ Partial Public Class XYChartNETCtl
         ElseIf bFreezeScale And dPrevScale > 0 Then
             dStep = dPrevScale
         Else
-            If bDateTime And (dHi - dLo) / iNumMajDivs <= 1 Then
+            If bLog Then
+                aSteps = Enumerable.Range(1, CInt(Math.Ceiling(dHi - dLo)) + 1).Select(Function(n) CDbl(n)).ToArray()
+                dBase = 1
+            ElseIf bDateTime And (dHi - dLo) / iNumMajDivs <= 1 Then
                 aSteps = New Double() {1, 2, 5, 10, 15, 30, 60, 120, 300, 600, 900, 1800, 3600, 7200, 10800, 21600, 43200, 86400}
                 dBase = 1 / 86400
             Else
                 aSteps = New Double() {1, 2, 5, 10, 20, 50, 100}
                 dBase = 10 ^ Math.Floor(Math.Log10((dHi - dLo) / iNumMajDivs))
-                If bLog And dBase < 1 Then dBase = 1
             End If
             For i = 0 To UBound(aSteps)
                 dStep = aSteps(i) * dBase
