@@ -8,24 +8,20 @@ Partial Public Class XYChartNETCtl
     ' height, the scale arithmetic, and the pixel of the first major tick. xScaleOffset comes from
     ' SetYScaleProperties and the width from CalcYScaleWidth afterwards, so neither is set here.
     Private Sub GenerateYScale(ByVal iScale As Integer)
-        Dim MaxTTHeight As Integer, xNumMajDivs As Integer, dMin As Double, dMax As Double, dOffset As Double
+        Dim MaxTTHeight As Integer, xNumMajDivs As Integer, dOffset As Double
         Try
             With typYScale(iScale)
                 ' The span of the ticks is the plot interior less the grid line width (as in CalcYScaleWidthLog).
                 MaxTTHeight = YScaleNLabel(iScale).Height - 2 * .Properties.xScaleOffset + .Properties.xLabelOffset
                 If MaxTTHeight <= 0 Then Exit Sub
-                dMin = .Properties.dMin
-                dMax = .Properties.dMax
                 If Not .Properties.bDateTime And (.Properties.tNumericFormat = "True/False" Or .Properties.tNumericFormat = "Yes/No" Or .Properties.tNumericFormat = "On/Off") Then
                     ' Boolean-style formats get one division over the scroll bounds, as on the X scales.
-                    xNumMajDivs = 1
-                    dMin = .Properties.dMinScroll
-                    dMax = .Properties.dMaxScroll
+                    .Results = fnGraphScale(.Properties.bLog, False, .Properties.bFreezeScale, If(.Properties.bLog, .Results.dLogScale, .Results.dScale), .Properties.dMinScroll, .Properties.dMaxScroll, .Properties.dScaleInterval, 1)
                 Else
                     ' Each label needs the font height plus dTickLabelSpacing times it as a gap, less one; at least 2.
                     xNumMajDivs = Math.Max(2, CInt(MaxTTHeight / (.Properties.dTickLabelSpacing * .Properties.ScaleFont.Height + .Properties.ScaleFont.Height) - 1))
+                    .Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, If(.Properties.bLog, .Results.dLogScale, .Results.dScale), .Properties.dMin, .Properties.dMax, .Properties.dScaleInterval, xNumMajDivs)
                 End If
-                .Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, If(.Properties.bLog, .Results.dLogScale, .Results.dScale), dMin, dMax, .Properties.dScaleInterval, xNumMajDivs)
                 If .Results.xNumMajorTicks < 1 Then Exit Sub
 
                 If .Properties.bLog Then
@@ -54,13 +50,14 @@ Partial Public Class XYChartNETCtl
     ' The scale arithmetic of the X and Y scales. The major step is dScaleInterval when set, the previous
     ' step (dPrevScale) while the scale is frozen, else the smallest step giving at most iNumMajDivs
     ' divisions: 1-2-5 steps, clock steps (1 s to 1 day) for date-times under a day, whole decades for
-    ' logs. A scale that is not frozen is widened to the enclosing major ticks (0.249..2.01 spans
-    ' 0..2.5); a frozen one keeps its limits. Linear: dMin/dMax are the first and last major tick, dScale
-    ' the step. Log: the same in decades (dLogScale), dLogMin/dLogMax the log10 of the first and last
-    ' major tick, and dScale the minor step of the first interval (1 for 1..10). xNumMajorTicks counts
-    ' the major ticks; 0 for limits it cannot scale. The pixel fields are left to the callers.
+    ' logs. A scale that is not frozen is widened to the enclosing major ticks and the limits passed in
+    ' are set to what it spans (0.249..2.01 becomes 0..2.5, as SyncAllXScales in XYCHART.CTL.vb tells);
+    ' a frozen one keeps its limits. In the results, linear: dMin/dMax are the first and last major tick
+    ' and dScale the step; log: the same in decades (dLogScale), dLogMin/dLogMax the log10 of the first
+    ' and last major tick, and dScale the minor step of the first interval (1 for 1..10). xNumMajorTicks
+    ' counts the major ticks, 0 for limits it cannot scale. The pixel fields are left to the callers.
     Private Function fnGraphScale(ByVal bLog As Boolean, ByVal bDateTime As Boolean, ByVal bFreezeScale As Boolean, _
-        ByVal dPrevScale As Double, ByVal dMin As Double, ByVal dMax As Double, ByVal dScaleInterval As Double, _
+        ByVal dPrevScale As Double, ByRef dMin As Double, ByRef dMax As Double, ByVal dScaleInterval As Double, _
         ByVal iNumMajDivs As Integer) As typSCALERESULTS
         Dim r As typSCALERESULTS, dLo As Double, dHi As Double, dStep As Double, dBase As Double, dFirst As Double
         Dim aSteps() As Double, i As Integer
@@ -110,6 +107,7 @@ Partial Public Class XYChartNETCtl
                 .dMin = dFirst : .dMax = dFirst + (.xNumMajorTicks - 1) * dStep
             End If
         End With
+        If Not bFreezeScale Then dMin = r.dAbsMin : dMax = r.dAbsMax
         Return r
     End Function
 
