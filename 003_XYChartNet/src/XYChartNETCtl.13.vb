@@ -230,6 +230,7 @@ Partial Public Class XYChartNETCtl
                     With m_XAxis(i).Scale
                         dMinVal = .ScaleManualMin
                         dMaxVal = .ScaleManualMax
+                        dScaleFactor = .ScaleFactor
                     End With
                     lTempScaleIndex = i
 
@@ -400,6 +401,7 @@ Partial Public Class XYChartNETCtl
                     With CType(m_YAxis(i).Scale, C_YScale)
                         dMinVal = .ScaleManualMin
                         dMaxVal = .ScaleManualMax
+                        dScaleFactor = .ScaleFactor
                     End With
                     lTempScaleIndex = i
 
