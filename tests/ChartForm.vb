@@ -1,0 +1,59 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+Imports XYChartNet
+Imports Xunit
+
+''' <summary>
+''' A shown form holding one XYChartNETCtl (docked to fill it), for the chart tests; run them under
+''' Xvfb. Pump lets queued paints and timers run. The control reports errors in message boxes:
+''' any that opens while the form lives is closed and its caption and text kept in Dialogs, so a
+''' test can check there was none. Classes using it join the "Chart" collection, which runs its
+''' tests one at a time.
+''' </summary>
+Public Class ChartForm
+    Inherits Form
+
+    Public ReadOnly Chart As XYChartNETCtl
+    Public ReadOnly Dialogs As New List(Of String)
+    Private WithEvents Watch As New Timer With {.Interval = 50}
+
+    Public Sub New(Optional ByVal width As Integer = 600, Optional ByVal height As Integer = 400)
+        ' Started first, so a message box from the control's constructor is caught too.
+        Watch.Start()
+        Chart = New XYChartNETCtl With {.Dock = DockStyle.Fill}
+        ClientSize = New Size(width, height)
+        Controls.Add(Chart)
+        Show()
+        Pump()
+    End Sub
+
+    ''' <summary>Runs the message loop for the given time.</summary>
+    Public Sub Pump(Optional ByVal ms As Integer = 200)
+        Dim stopAt As Date = Now.AddMilliseconds(ms)
+        Do
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop While Now < stopAt
+    End Sub
+
+    Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If f IsNot Me AndAlso f.Modal Then
+                ' Mono's message box keeps its text in a private field.
+                Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                Dialogs.Add(f.Text & ": " & If(text Is Nothing, "", text.GetValue(f)))
+                f.Close()
+            End If
+        Next
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then Watch.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+
+End Class
+
+<CollectionDefinition("Chart", DisableParallelization:=True)>
+Public Class ChartCollection
+End Class
