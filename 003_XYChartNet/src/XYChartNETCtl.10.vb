@@ -546,9 +546,13 @@ Partial Public Class XYChartNETCtl
                                 CloseNULLData = False
                                 ' The array is sized for the worst case. The on/off step branches
                                 ' add three points per sample pair, and there are fewer pairs than
-                                ' samples. A fresh array per run keeps points from the previous
-                                ' run out of this one.
-                                ReDim ArrPoints(Profile.NumSamples * 3)
+                                ' samples. Only the first NumPoints entries are read, so a run that
+                                ' drew nothing leaves the array for the next: every empty sample
+                                ' starts a run, and a new array each time made a trend of
+                                ' thousands of empty samples take seconds to draw.
+                                If ArrPoints Is Nothing OrElse ArrPoints.Length <> Profile.NumSamples * 3 + 1 Then
+                                    ReDim ArrPoints(Profile.NumSamples * 3)
+                                End If
 
                                 Do While SampleOK
                                     If SampleNum < Profile.NumSamples - LastSampleStep Then
