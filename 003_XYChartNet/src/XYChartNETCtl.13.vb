@@ -457,6 +457,8 @@ Partial Public Class XYChartNETCtl
                         gstrErrLastAction = "Crosshairs unselect"
                         CrosshairsSelect = False
                         bCrosshairsUnSelected = True
+                        ' Gives back the room selecting took for the Y value in the legend.
+                        DisableCrosshairsNCoords(True)
                         RaiseEvent CrossHairsNotSelected()
                     Else
                         gstrErrLastAction = "CrosshairsSelect"
@@ -498,6 +500,7 @@ Partial Public Class XYChartNETCtl
                         ' Leaving crosshairs by choosing zoom sets bZoomInSelected instead of
                         ' bCrosshairsUnSelected.
                         bZoomInSelected = True
+                        DisableCrosshairsNCoords(True)
                         RaiseEvent CrossHairsNotSelected()
                     End If
 
@@ -520,6 +523,7 @@ Partial Public Class XYChartNETCtl
                         If CrosshairsSelect Then
                             CrosshairsSelect = False
                             bCrosshairsUnSelected = True
+                            DisableCrosshairsNCoords(True)
                             RaiseEvent CrossHairsNotSelected()
                         End If
                         'Set the toolbar and chart button states.  Redraw the toolbar

@@ -186,6 +186,11 @@ Partial Public Class XYChartNETCtl
         ' Defaults.
         InitProperties()
 
+        ' The hover timer shows the toolbar tooltips; shown or hidden toolbar buttons need a new
+        ' layout (Buttons is no WithEvents field, so it is joined here).
+        AddHandler ToolbarHoverTimer.Tick, AddressOf ToolbarHover
+        AddHandler m_Toolbar.Buttons.ButtonStateChange, AddressOf ToolbarButtons_ButtonStateChange
+
     End Sub
 
     ' UserControl overrides dispose to clean up the component list.

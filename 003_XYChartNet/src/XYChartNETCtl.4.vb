@@ -26,6 +26,8 @@ Partial Public Class XYChartNETCtl
             bInYScaleArea = False
             bInXScaleArea = False
             bInLegendArea = False
+            bInToolbarArea = False
+            ToolbarDownButtonIndex = -1
 
             gstrErrLastAction = "MouseDown location"
             ' Stacked levels are tested from FirstYStackIndex to LastYStackIndex. Edges are
@@ -130,6 +132,7 @@ Partial Public Class XYChartNETCtl
                             Next
                             bInToolbarMouseDown = True
                             PrevToolbarButtonIndex = ToolbarButtonIndex
+                            If e.Button = MouseButtons.Left Then ToolbarDownButtonIndex = ToolbarButtonIndex
                             ' Pressing a toolbar button cancels any pending hover. MouseUp
                             ' restarts the timer.
                             With ToolbarHoverTimer
@@ -245,6 +248,7 @@ Partial Public Class XYChartNETCtl
             bInYScaleArea = False
             bInXScaleArea = False
             bInLegendArea = False
+            bInToolbarArea = False
 
             gstrErrLastAction = "MouseUp location"
             If m_YStacking Then
@@ -328,6 +332,12 @@ Partial Public Class XYChartNETCtl
                                 End If
                             Next
                             PrevToolbarButtonIndex = ToolbarButtonIndex
+                            ' A left button pressed and released on the same toolbar button
+                            ' clicks it.
+                            If e.Button = MouseButtons.Left And ToolbarButtonIndex = ToolbarDownButtonIndex Then
+                                ToolbarDownButtonIndex = -1
+                                ToolBarButtonClick(ToolbarButtonIndex)
+                            End If
                             ' Releasing over a toolbar button starts a 1.5 second hover timer for
                             ' that button.
                             With ToolbarHoverTimer
