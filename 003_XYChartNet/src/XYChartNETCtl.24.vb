@@ -159,6 +159,8 @@ Partial Public Class XYChartNETCtl
         dblDataWindow = dMax - dMin
         dblAbsDataWindow = dAbsMax - dAbsMin
         If Not (dblAbsDataWindow > 0) Then Exit Sub
+        ' A generated scale can end a hair outside the absolute range; the travel stays >= 0.
+        If dblDataWindow > dblAbsDataWindow Then dblDataWindow = dblAbsDataWindow
         If bFromMax Then
             dblOffset = dAbsMax - dMax
         Else
