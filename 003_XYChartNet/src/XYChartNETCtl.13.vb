@@ -460,6 +460,8 @@ Partial Public Class XYChartNETCtl
                         gstrErrLastAction = "Crosshairs unselect"
                         CrosshairsSelect = False
                         bCrosshairsUnSelected = True
+                        ' Gives back the room selecting took for the Y value in the legend.
+                        DisableCrosshairsNCoords(True)
                         RaiseEvent CrossHairsNotSelected()
                     Else
                         gstrErrLastAction = "CrosshairsSelect"
@@ -501,6 +503,7 @@ Partial Public Class XYChartNETCtl
                         ' Leaving crosshairs by choosing zoom sets bZoomInSelected instead of
                         ' bCrosshairsUnSelected.
                         bZoomInSelected = True
+                        DisableCrosshairsNCoords(True)
                         RaiseEvent CrossHairsNotSelected()
                     End If
 
@@ -523,6 +526,7 @@ Partial Public Class XYChartNETCtl
                         If CrosshairsSelect Then
                             CrosshairsSelect = False
                             bCrosshairsUnSelected = True
+                            DisableCrosshairsNCoords(True)
                             RaiseEvent CrossHairsNotSelected()
                         End If
                         'Set the toolbar and chart button states.  Redraw the toolbar
