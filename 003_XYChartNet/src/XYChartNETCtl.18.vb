@@ -134,8 +134,10 @@ Partial Public Class XYChartNETCtl
             ' The log and the source share the name sEventSource, which lets Clear delete the log
             ' by that same name.
             EventLog.CreateEventSource(sEventSource, sEventSource)
+            ' On Windows CreateEventSource has made this key; Mono's event log makes none, so it
+            ' is created here when missing (in Mono's own registry store).
             Dim Key As RegistryKey = _
-                Registry.LocalMachine.OpenSubKey(LOGEVENT_REGKEY, True)
+                Registry.LocalMachine.CreateSubKey(LOGEVENT_REGKEY)
             If Key Is Nothing Then
                 ' This re-enters WriteLog, and CreateEventSource exits early there because the
                 ' source now exists, so the call does not recurse again.
@@ -158,8 +160,14 @@ Partial Public Class XYChartNETCtl
         Private Sub WriteLog(ByVal Message As String, ByVal type As EventLogEntryType)
             ' While Enable is False nothing is written and no event source is created.
             If mvarEnable Then
-                CreateEventSource()
-                EventLog.WriteEntry(sEventSource, Formatted(Message), type)
+                ' The callers run inside Catch blocks: a log that cannot be written (no rights
+                ' to create the source or its key) must not throw from there. The message still
+                ' reaches the screen through the caller when DisplayErrorMsg is set.
+                Try
+                    CreateEventSource()
+                    EventLog.WriteEntry(sEventSource, Formatted(Message), type)
+                Catch ex As Exception
+                End Try
             End If
         End Sub
 

@@ -530,7 +530,7 @@ Partial Public Class XYChartNETCtl
         Dim yMarg As Double
         Dim xMarg As Double
 
-        Dim iTmpVar As Integer
+        Dim dTmpVar As Double
         Dim dOldAspectRatio As Double
         Dim dNewAspectRatio As Double
 
@@ -539,15 +539,17 @@ Partial Public Class XYChartNETCtl
 
         Try
             gstrErrLastAction = ""
-            With PrintDocument.DefaultPageSettings
+            ' e.PageSettings holds what the print or preview uses, including changes made in the
+            ' print dialog.
+            With e.PageSettings
                 ' The printable size is taken from portrait paper dimensions, so width and height
                 ' are swapped for landscape.
                 yMarg = .PaperSize.Height - .Margins.Top - .Margins.Bottom
                 xMarg = .PaperSize.Width - .Margins.Left - .Margins.Right
                 If (.Landscape) Then
-                    iTmpVar = yMarg
+                    dTmpVar = yMarg
                     yMarg = xMarg
-                    xMarg = iTmpVar
+                    xMarg = dTmpVar
                 End If
                 iXMarg = .Margins.Left
                 iYMarg = .Margins.Top
