@@ -98,33 +98,42 @@ Partial Public Class XYChartNETCtl
             SaveFileDialog.Dispose()
 
             gstrErrLastAction = "Case on filter"
-            ' The order of these cases must match the order of entries in the Filter string above,
-            ' because FilterIndex is 1-based. For example, index 6 is the sixth entry, PNG. Index
-            ' 0 means the dialog was cancelled or OpenFile returned Nothing, so nothing is saved.
-            Select Case lFilterIndex
-                Case 0
-                Case 1
-                    gMemImage.Save(strFileName, ImageFormat.Bmp)
-                Case 2
-                    gMemImage.Save(strFileName, ImageFormat.Emf)
-                Case 3
-                    gMemImage.Save(strFileName, ImageFormat.Exif)
-                Case 4
-                    gMemImage.Save(strFileName, ImageFormat.Gif)
-                Case 5
-                    gMemImage.Save(strFileName, ImageFormat.Jpeg)
-                Case 6
-                    gMemImage.Save(strFileName, ImageFormat.Png)
-                Case 7
-                    gMemImage.Save(strFileName, ImageFormat.Tiff)
-                Case 8
-                    gMemImage.Save(strFileName, ImageFormat.Wmf)
-            End Select
+            SaveChartImage(strFileName, lFilterIndex)
         Catch ex As Exception
             m_LogEvent.ErrHandling("SaveImageSelected", ex.Message, gstrErrLastAction, gbPrevErrEncountered)
             ' This records that an error has occurred, for the ErrHandling calls that follow.
             If Not gbPrevErrEncountered Then gbPrevErrEncountered = True
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Saves the captured chart image (gMemImage) to a file in the format of the save dialog's
+    ''' filter entry; what follows the dialog in SaveImageSelected.</summary>
+    ''' <param name="strFileName">The file chosen in the dialog.</param>
+    ''' <param name="lFilterIndex">The dialog's FilterIndex; 0 saves nothing.</param>
+    Private Sub SaveChartImage(ByVal strFileName As String, ByVal lFilterIndex As Integer)
+        ' The order of these cases must match the order of entries in SaveImageSelected's Filter,
+        ' because FilterIndex is 1-based. For example, index 6 is the sixth entry, PNG. Index
+        ' 0 means the dialog was cancelled or OpenFile returned Nothing, so nothing is saved.
+        Select Case lFilterIndex
+            Case 0
+            Case 1
+                gMemImage.Save(strFileName, ImageFormat.Bmp)
+            Case 2
+                gMemImage.Save(strFileName, ImageFormat.Emf)
+            Case 3
+                gMemImage.Save(strFileName, ImageFormat.Exif)
+            Case 4
+                gMemImage.Save(strFileName, ImageFormat.Gif)
+            Case 5
+                gMemImage.Save(strFileName, ImageFormat.Jpeg)
+            Case 6
+                gMemImage.Save(strFileName, ImageFormat.Png)
+            Case 7
+                gMemImage.Save(strFileName, ImageFormat.Tiff)
+            Case 8
+                gMemImage.Save(strFileName, ImageFormat.Wmf)
+        End Select
     End Sub
 
     ''' <summary>
