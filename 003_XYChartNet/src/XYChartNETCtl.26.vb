@@ -117,8 +117,10 @@ Partial Public Class XYChartNETCtl
                 Exit Property
             End If
             m_NumXScales = Value
+            ' A profile on a scale that no longer exists moves to scale 0.
             For i = 0 To m_NumProfiles - 1
                 m_Profile(i).SetXScaleUB(Value - 1)
+                If m_Profile(i).XScale >= Value Then m_Profile(i).XScale = 0
             Next
             CalcAbsXY = True
         End Set
@@ -136,8 +138,10 @@ Partial Public Class XYChartNETCtl
                 Exit Property
             End If
             m_NumYScales = Value
+            ' A profile on a scale that no longer exists moves to scale 0.
             For i = 0 To m_NumProfiles - 1
                 m_Profile(i).SetYScaleUB(Value - 1)
+                If m_Profile(i).YScale >= Value Then m_Profile(i).YScale = 0
             Next
             For i = 0 To 99
                 m_YStack(i).SetNumYScales(Value)
