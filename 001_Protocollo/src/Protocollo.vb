@@ -425,7 +425,7 @@ Public Class Protocol
 
             ' Bytes beyond the expected length are discarded so that they cannot prefix the next
             ' reply.
-            m_CommPort.ReadExisting() ' flush IO buffer
+            m_CommPort.DiscardInBuffer() ' flush IO buffer
 
             If m_CurrentTask.GetData(replyBuff) Then
 
@@ -852,7 +852,7 @@ Public Class Protocol
         m_CommPort.Open()
 
         ' Bytes already waiting on the line are dropped before polling starts.
-        m_CommPort.ReadExisting()
+        m_CommPort.DiscardInBuffer()
 
         ' Starting at -1 makes the first NextNormalTask pick element 0.
         m_TaskIndex = -1
