@@ -134,6 +134,7 @@ Public Class Protocol
             Case ProtocolSettings.ProtocolBaudrate.BR_57600 : m_CommPort.BaudRate = 57600 : Exit Select
             Case ProtocolSettings.ProtocolBaudrate.BR_115200 : m_CommPort.BaudRate = 115200 : Exit Select
             Case ProtocolSettings.ProtocolBaudrate.BR_230400 : m_CommPort.BaudRate = 230400 : Exit Select
+            Case ProtocolSettings.ProtocolBaudrate.BR_460800 : m_CommPort.BaudRate = 460800 : Exit Select
             Case ProtocolSettings.ProtocolBaudrate.BR_921600 : m_CommPort.BaudRate = 921600 : Exit Select
             ' Unknown baudrate values fall back to 57600.
             Case Else : m_CommPort.BaudRate = 57600 : Exit Select
