@@ -2,7 +2,7 @@
 ''' The program's start: loads the device description, finds the port and rate where the device
 ''' answers, then lets the user tick the processes to plot.
 ''' </summary>
-Module Start
+Public Module Start
 
     ''' <summary>
     ''' The data file, shipped in the program's folder. Its lines are "SlaveID=n",
