@@ -3,7 +3,7 @@
 ''' by the start.
 ''' </summary>
 Public Class Device
-    Public SlaveID As Byte = 1
+    Public SlaveID As Byte
     ''' <summary>
     ''' Process objects, in the data file's order; after FormCheck only the ticked ones.
     ''' </summary>
