@@ -134,6 +134,7 @@ Public Class Protocol
             Case ProtocolSettings.ProtocolBaudrate.BR_57600 : m_CommPort.BaudRate = 57600 : Exit Select
             Case ProtocolSettings.ProtocolBaudrate.BR_115200 : m_CommPort.BaudRate = 115200 : Exit Select
             Case ProtocolSettings.ProtocolBaudrate.BR_230400 : m_CommPort.BaudRate = 230400 : Exit Select
+            Case ProtocolSettings.ProtocolBaudrate.BR_460800 : m_CommPort.BaudRate = 460800 : Exit Select
             Case ProtocolSettings.ProtocolBaudrate.BR_921600 : m_CommPort.BaudRate = 921600 : Exit Select
             ' Unknown baudrate values fall back to 57600.
             Case Else : m_CommPort.BaudRate = 57600 : Exit Select
@@ -425,7 +426,7 @@ Public Class Protocol
 
             ' Bytes beyond the expected length are discarded so that they cannot prefix the next
             ' reply.
-            m_CommPort.ReadExisting() ' flush IO buffer
+            m_CommPort.DiscardInBuffer() ' flush IO buffer
 
             If m_CurrentTask.GetData(replyBuff) Then
 
@@ -852,7 +853,7 @@ Public Class Protocol
         m_CommPort.Open()
 
         ' Bytes already waiting on the line are dropped before polling starts.
-        m_CommPort.ReadExisting()
+        m_CommPort.DiscardInBuffer()
 
         ' Starting at -1 makes the first NextNormalTask pick element 0.
         m_TaskIndex = -1
