@@ -28,7 +28,7 @@ Partial Class FormPlot
         'XyChart
         '
         Me.XyChart.BackgroundImage = CType(resources.GetObject("XyChart.BackgroundImage"), System.Drawing.Image)
-        Me.XyChart.Border.LineOption = XYChartNet.XYChartNETCtl.LineOptions.lnNone
+        Me.XyChart.Border.LineOption = XYChartNet.XYChartNETCtl.LineOptions.loNone
         Me.XyChart.CausesValidation = False
         Me.XyChart.Dock = System.Windows.Forms.DockStyle.Fill
         Me.XyChart.Location = New System.Drawing.Point(0, 0)

@@ -48,11 +48,11 @@ Public Class FormPlot
             ' A custom export button makes the control raise ExportDataButtonSelected, which is
             ' handled below to write the tab-separated file.
             If ActViewMdl.ExportEnabled Then
-                .ExportFileDelimiter = ";"
-                .ExportDataButtonCaption = My.Resources.Messages.ExportDataToFile
-                .ExportDataButtonType = XYChartNet.XYChartNETCtl.ExportDataTypes.exCustom
+                .Toolbar.Buttons.ExportDataDelimiter = ";"
+                .Toolbar.Buttons.ExportDataToolTipText = My.Resources.Messages.ExportDataToFile
+                .OverrideExportDataButton = True
             Else
-                .ExportDataButtonType = XYChartNet.XYChartNETCtl.ExportDataTypes.exAll
+                .OverrideExportDataButton = False
             End If
 
             .Legend.Visible = True
@@ -64,7 +64,7 @@ Public Class FormPlot
             ' Make the plot background (actual plot area interior) transparent.
             .Plot.Transparent = True
             ' Hide the border around the actual plot area.
-            .Plot.Border.LineOption = XYChartNet.XYChartNETCtl.LineOptions.lnNone
+            .Plot.Border.LineOption = XYChartNet.XYChartNETCtl.LineOptions.loNone
 
             SetToolbar()
             SetToolTips()
@@ -73,8 +73,8 @@ Public Class FormPlot
             With loYScale
                 ' Configure the y-scale.
                 loLine = .Grid
-                loLine.LineOption = XYChartNet.XYChartNETCtl.LineOptions.lnSolid
-                loLine.LineStyle = XYChartNet.XYChartNETCtl.StyleOptions.stSmallDot
+                loLine.LineOption = XYChartNet.XYChartNETCtl.LineOptions.loCustom
+                loLine.LineStyle = XYChartNet.XYChartNETCtl.StyleOptions.soDot
                 loLine.LineColor = Color.Green
 
                 'Note use of object variable to reference the Yscale's property 
@@ -109,8 +109,8 @@ Public Class FormPlot
             With loXScale
                 ' Configure the x-scale grid: line type, style and color.
                 loLine = .Grid
-                loLine.LineOption = XYChartNet.XYChartNETCtl.LineOptions.lnSolid
-                loLine.LineStyle = XYChartNet.XYChartNETCtl.StyleOptions.stSmallDot
+                loLine.LineOption = XYChartNet.XYChartNETCtl.LineOptions.loCustom
+                loLine.LineStyle = XYChartNet.XYChartNETCtl.StyleOptions.soDot
                 loLine.LineColor = Color.Green
 
                 ' Note use of object variable to reference the properties of the x-scale
@@ -124,7 +124,7 @@ Public Class FormPlot
                     ' column 0 back into a Date with FromOADate.
                     .ScaleManualMin = startTime.ToOADate()
                     .ScaleManualMax = startTime.AddSeconds(60).ToOADate()
-                    .FormatStyle = XYChartNet.XYChartNETCtl.FormatStyles.fsTime
+                    .FormatStyle = XYChartNet.XYChartNETCtl.FormatStyles.fsDateTime
                     .DateTimeFormat = "HH.mm.ss"
                     ' Define the x-scale's label.
                     .Label = "Time (s)"
@@ -144,11 +144,11 @@ Public Class FormPlot
                     .YScale = 0
                     ' Use the profile's descriptive name as its Label.
                     .Label = CType(ActDevice.Processes(indexProfile), Process).Name
-                    .LineOption = XYChartNet.XYChartNETCtl.LineOptions.lnSolid
-                    .LineWidth = XYChartNet.XYChartNETCtl.WidthOptions.ltWidth4
-                    .LineStyle = XYChartNet.XYChartNETCtl.StyleOptions.stSolid
+                    .LineOption = XYChartNet.XYChartNETCtl.LineOptions.loCustom
+                    .LineWidth = XYChartNet.XYChartNETCtl.WidthOptions.woFourPoint
+                    .LineStyle = XYChartNet.XYChartNETCtl.StyleOptions.soSolid
                     .LineColor = CType(ActDevice.Processes(indexProfile), Process).LineColor
-                    .MarkerOption = XYChartNet.XYChartNETCtl.LineOptions.lnNone
+                    .MarkerOption = XYChartNet.XYChartNETCtl.LineOptions.loNone
                     ' Each profile holds at most NUM_SAMPLES points.
                     .NumSamples = NUM_SAMPLES
 
@@ -164,7 +164,7 @@ Public Class FormPlot
             loCrosshairsProp = .Crosshairs
 
             loCrosshairsProp.Color = Color.Green
-            loCrosshairsProp.Width = XYChartNet.XYChartNETCtl.WidthOptions.ltWidth6
+            loCrosshairsProp.Width = XYChartNet.XYChartNETCtl.WidthOptions.woFivePoint
             loCrosshairsProp.HorizontalVisible = False
             loCrosshairsProp.YCoordInLegend = True
             loCrosshairsProp.CoordsBackcolor = Color.Green
@@ -209,7 +209,7 @@ Public Class FormPlot
         loToolbar = XyChart.Toolbar
         loToolbar.Visible = True
         loToolbar.BackColor = System.Drawing.Color.LightSteelBlue
-        loToolbar.Dock = XYChartNet.XYChartNETCtl.PositionOptions.ctTop
+        loToolbar.Dock = XYChartNet.XYChartNETCtl.PositionOptions.poTop
 
         loToolbarButtons = loToolbar.Buttons
         ' Zoom, pan, crosshairs, print, save and export are offered only while the plot is paused.
@@ -296,7 +296,7 @@ Public Class FormPlot
         ' below 1), so the axis spans 19 to 81. A range of 500 gives a padding of 5.
         XyChart.YAxis(0).Scale.ScaleManualMin = minStoredValue - (Math.Max((rangeValue * 0.01), 1))
         XyChart.YAxis(0).Scale.ScaleManualMax = maxStoredValue + (Math.Max((rangeValue * 0.01), 1))
-        XyChart.Trend.AddData(1, data, XYChartNet.XYChartNETCtl.AppendOpts.aoNone)
+        XyChart.Trend.AddData(1, data, XYChartNet.XYChartNETCtl.AppendOpts.aoAppendToEnd)
         XyChart.Refresh()
     End Sub
 

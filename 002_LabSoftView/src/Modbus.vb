@@ -4,6 +4,12 @@
 ''' </summary>
 Public Class Modbus
 
+    ''' <summary>
+    ''' The link that polls the plotted processes, and each one's register as last read.
+    ''' </summary>
+    Private m_Link As Protocol
+    Private m_Registers()() As Short
+
     Public Enum TestResult
         OK
         No_Reply
@@ -37,6 +43,43 @@ Public Class Modbus
 
         If link.Accomplished AndAlso link.LostPacketCounter = 0 Then Return TestResult.OK
         Return TestResult.No_Reply
+    End Function
+
+    ''' <summary>
+    ''' Polls every process of ActDevice, one read task each, at COMcom and baudrate, 8N1.
+    ''' </summary>
+    Public Sub StartPolling(ByVal com As Integer, ByVal baudrate As ProtocolSettings.ProtocolBaudrate)
+        m_Link = New Protocol(New ProtocolSettings(com, ProtocolSettings.ProtocolFormat.F_8_N_1, baudrate))
+        ReDim m_Registers(ActDevice.Processes.Count - 1)
+        For i As Integer = 0 To ActDevice.Processes.Count - 1
+            ReDim m_Registers(i)(0)
+            Dim reader As New Protocollo.Task(ActDevice.SlaveID, Protocollo.Task.TaskType.Read_Regs, CType(ActDevice.Processes(i), Process).Register, m_Registers(i))
+            reader.Enabled = True
+            m_Link.AddTask(reader)
+        Next
+        m_Link.StartProtocol()
+    End Sub
+
+    Public Sub StopPolling()
+        m_Link.StopProtocol()
+    End Sub
+
+    ''' <summary>
+    ''' One row for FormPlot.AddData: the time as an OLE date in column 0 and each 2i, process i's
+    ''' value in 2i+1, FormPlot.NULL_VALUE while the device is off-line.
+    ''' </summary>
+    Public Function ReadRow() As Double(,)
+        Dim row(0, 2 * ActDevice.Processes.Count - 1) As Double
+        Dim time As Double = Now.ToOADate()
+        For i As Integer = 0 To ActDevice.Processes.Count - 1
+            row(0, 2 * i) = time
+            If m_Link.IsOffLine(ActDevice.SlaveID) Then
+                row(0, 2 * i + 1) = FormPlot.NULL_VALUE
+            Else
+                row(0, 2 * i + 1) = m_Registers(i)(0)
+            End If
+        Next
+        Return row
     End Function
 
 End Class

@@ -26,6 +26,10 @@ Public Module Start
         Dim choice As FormCheck = NewFormCheck()
         If choice.ShowDialog() <> DialogResult.OK Then Exit Sub
         KeepChecked(choice)
+
+        ' The ticked processes are polled at the port and rate the scan found, and plotted live.
+        scan.Comm.StartPolling(scan.Com, scan.Baudrate)
+        Application.Run(NewFormPlot(scan.Comm))
     End Sub
 
     Public Sub LoadDevice(ByVal fileName As String)
@@ -72,6 +76,23 @@ Public Module Start
             choice.Check(i).Checked = True
         Next
         Return choice
+    End Function
+
+    ''' <summary>
+    ''' The live plot: every SAMPLE_TIME second(s) one row read by comm goes to the plot while it is
+    ''' Running. Closing the plot stops the polling.
+    ''' </summary>
+    Public Function NewFormPlot(ByVal comm As Modbus) As FormPlot
+        Dim plot As New FormPlot
+        Dim sampler As New Timer
+        sampler.Interval = FormPlot.SAMPLE_TIME * 1000
+        AddHandler sampler.Tick, Sub() If plot.Running Then plot.AddData(comm.ReadRow())
+        AddHandler plot.Load, Sub() sampler.Start()
+        AddHandler plot.FormClosed, Sub()
+                                        sampler.Dispose()
+                                        comm.StopPolling()
+                                    End Sub
+        Return plot
     End Function
 
     ''' <summary>
