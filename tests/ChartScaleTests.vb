@@ -110,13 +110,14 @@ Public Class ChartScaleTests
 
     <Fact>
     Public Sub ManualLimitsAreHonoured()
-        Using f = Drawn(Sub(c) Manual(c.YAxis(0).Scale, 0, 50))
+        ' The ends stay where they are set, between ticks.
+        Using f = Drawn(Sub(c) Manual(c.YAxis(0).Scale, 19, 81))
             Dim ry = Results(f.Chart, "typYScale", 0)
-            Assert.Equal(0.0, R(ry, "dAbsMin"))
-            Assert.Equal(50.0, R(ry, "dAbsMax"))
+            Assert.Equal(19.0, R(ry, "dAbsMin"))
+            Assert.Equal(81.0, R(ry, "dAbsMax"))
             Dim l = Labels(f.Chart, "typYScale", 0)
-            Assert.Equal("0", l.First())
-            Assert.Equal("50", l.Last())
+            Assert.Equal("20", l.First())
+            Assert.Equal("80", l.Last())
         End Using
     End Sub
 
@@ -150,7 +151,7 @@ Public Class ChartScaleTests
     Public Sub LogScaleTicksAreDecades()
         Using f = Drawn(Sub(c)
                             c.YAxis(0).Scale.ScaleType = ScaleTypes.stLog
-                            Manual(c.YAxis(0).Scale, 3, 700)
+                            Manual(c.YAxis(0).Scale, 0.3, 7000)
                         End Sub)
             Assert.Equal({"1", "10", "100", "1000"}, Labels(f.Chart, "typYScale", 0))
             Assert.Empty(f.Dialogs)
@@ -163,14 +164,17 @@ Public Class ChartScaleTests
         Using f = Drawn(Sub(c)
                             c.XAxis(0).Scale.FormatStyle = FormatStyles.fsDateTime
                             c.XAxis(0).Scale.DateTimeFormat = "HH:mm:ss"
-                            Manual(c.XAxis(0).Scale, t0.ToOADate(), t0.AddSeconds(55).ToOADate())
+                            Manual(c.XAxis(0).Scale, t0.ToOADate(), t0.AddSeconds(58).ToOADate())
                         End Sub)
             Dim l = Labels(f.Chart, "typXScale", 0)
-            Assert.Equal("12:00:00", l.First())
-            Assert.Equal("12:01:00", l.Last())
             Dim steps = l.Zip(l.Skip(1), Function(a, b) (TimeSpan.Parse(b) - TimeSpan.Parse(a)).TotalSeconds).Distinct().ToArray()
             Assert.Single(steps)
             Assert.Contains(steps(0), {5.0, 10.0, 15.0, 30.0})
+            ' The first tick is the first clock step after the set start, the last one is 12:01:00.
+            Dim first As Double = TimeSpan.Parse(l.First()).TotalSeconds - t0.TimeOfDay.TotalSeconds
+            Assert.InRange(first, 0.0, steps(0))
+            Assert.Equal(0.0, TimeSpan.Parse(l.First()).TotalSeconds Mod steps(0))
+            Assert.Equal("12:01:00", l.Last())
         End Using
     End Sub
 

@@ -576,9 +576,9 @@ Partial Public Class XYChartNETCtl
                 'Calculate scaling factor
                 gstrErrLastAction = "Set Results"
                 If bAutoNumTic Then
-                    typXScale(iScale).Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, typXScale(iScale).Results.dScale, .Properties.dMin, .Properties.dMax, .Properties.dScaleInterval, xNumMajDivs)
+                    typXScale(iScale).Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, typXScale(iScale).Results.dScale, .Properties.dMin, .Properties.dMax, .Properties.dScaleInterval, xNumMajDivs, m_XAxis(iScale).Scale.ScaleMode = ScaleModes.smManual)
                 Else
-                    typXScale(iScale).Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, typXScale(iScale).Results.dScale, .Properties.dMinScroll, .Properties.dMaxScroll, .Properties.dScaleInterval, xNumMajDivs)
+                    typXScale(iScale).Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, typXScale(iScale).Results.dScale, .Properties.dMinScroll, .Properties.dMaxScroll, .Properties.dScaleInterval, xNumMajDivs, m_XAxis(iScale).Scale.ScaleMode = ScaleModes.smManual)
                 End If
 
                 ' Results from fnGraphScale are kept, but pixel positions are not updated.
@@ -747,7 +747,7 @@ Partial Public Class XYChartNETCtl
                 gstrErrLastAction = "Set Results"
                 ' The current dLogScale is passed, and dMin/dMax are always used, with no Boolean
                 ' special case here.
-                typXScale(iScale).Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, typXScale(iScale).Results.dLogScale, .Properties.dMin, .Properties.dMax, .Properties.dScaleInterval, xNumMajDivs)
+                typXScale(iScale).Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, typXScale(iScale).Results.dLogScale, .Properties.dMin, .Properties.dMax, .Properties.dScaleInterval, xNumMajDivs, m_XAxis(iScale).Scale.ScaleMode = ScaleModes.smManual)
 
                 If typXScale(iScale).Results.xNumMajorTicks < 1 Then Exit Sub
 

@@ -16,11 +16,11 @@ Partial Public Class XYChartNETCtl
                 If MaxTTHeight <= 0 Then Exit Sub
                 If Not .Properties.bDateTime And (.Properties.tNumericFormat = "True/False" Or .Properties.tNumericFormat = "Yes/No" Or .Properties.tNumericFormat = "On/Off") Then
                     ' Boolean-style formats get one division over the scroll bounds, as on the X scales.
-                    .Results = fnGraphScale(.Properties.bLog, False, .Properties.bFreezeScale, If(.Properties.bLog, .Results.dLogScale, .Results.dScale), .Properties.dMinScroll, .Properties.dMaxScroll, .Properties.dScaleInterval, 1)
+                    .Results = fnGraphScale(.Properties.bLog, False, .Properties.bFreezeScale, If(.Properties.bLog, .Results.dLogScale, .Results.dScale), .Properties.dMinScroll, .Properties.dMaxScroll, .Properties.dScaleInterval, 1, m_YAxis(iScale).Scale.ScaleMode = ScaleModes.smManual)
                 Else
                     ' Each label needs the font height plus dTickLabelSpacing times it as a gap, less one; at least 2.
                     xNumMajDivs = Math.Max(2, CInt(MaxTTHeight / (.Properties.dTickLabelSpacing * .Properties.ScaleFont.Height + .Properties.ScaleFont.Height) - 1))
-                    .Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, If(.Properties.bLog, .Results.dLogScale, .Results.dScale), .Properties.dMin, .Properties.dMax, .Properties.dScaleInterval, xNumMajDivs)
+                    .Results = fnGraphScale(.Properties.bLog, .Properties.bDateTime, .Properties.bFreezeScale, If(.Properties.bLog, .Results.dLogScale, .Results.dScale), .Properties.dMin, .Properties.dMax, .Properties.dScaleInterval, xNumMajDivs, m_YAxis(iScale).Scale.ScaleMode = ScaleModes.smManual)
                 End If
                 If .Results.xNumMajorTicks < 1 Then Exit Sub
 
@@ -50,15 +50,15 @@ Partial Public Class XYChartNETCtl
     ' The scale arithmetic of the X and Y scales. The major step is dScaleInterval when set, the previous
     ' step (dPrevScale) while the scale is frozen, else the smallest step giving at most iNumMajDivs
     ' divisions: 1-2-5 steps, clock steps (1 s to 1 day) for date-times under a day, whole decades for
-    ' logs. A scale that is not frozen is widened to the enclosing major ticks and the limits passed in
-    ' are set to what it spans (0.249..2.01 becomes 0..2.5, as SyncAllXScales in XYCHART.CTL.vb tells);
-    ' a frozen one keeps its limits. In the results, linear: dMin/dMax are the first and last major tick
+    ' logs. An auto scale that is not frozen is widened to the enclosing major ticks and the limits passed
+    ' in are set to what it spans (0.249..2.01 becomes 0..2.5, as SyncAllXScales in XYCHART.CTL.vb tells);
+    ' a frozen or manual (bManual) one keeps its limits. In the results, linear: dMin/dMax are the first and last major tick
     ' and dScale the step; log: the same in decades (dLogScale), dLogMin/dLogMax the log10 of the first
     ' and last major tick, and dScale the minor step of the first interval (1 for 1..10). xNumMajorTicks
     ' counts the major ticks, 0 for limits it cannot scale. The pixel fields are left to the callers.
     Private Function fnGraphScale(ByVal bLog As Boolean, ByVal bDateTime As Boolean, ByVal bFreezeScale As Boolean, _
         ByVal dPrevScale As Double, ByRef dMin As Double, ByRef dMax As Double, ByVal dScaleInterval As Double, _
-        ByVal iNumMajDivs As Integer) As typSCALERESULTS
+        ByVal iNumMajDivs As Integer, Optional ByVal bManual As Boolean = False) As typSCALERESULTS
         Dim r As typSCALERESULTS, dLo As Double, dHi As Double, dStep As Double, dBase As Double, dFirst As Double
         Dim aSteps() As Double, i As Integer
         If Not (dMax > dMin) Or Double.IsInfinity(dMax - dMin) Or (bLog And dMin <= 0) Or iNumMajDivs < 1 Then Return r
@@ -89,7 +89,7 @@ Partial Public Class XYChartNETCtl
         End If
         If bLog Then dStep = Math.Max(1, Math.Round(dStep))
 
-        If Not bFreezeScale Then
+        If Not bFreezeScale And Not bManual Then
             dLo = Math.Floor(dLo / dStep + 0.000001) * dStep
             dHi = Math.Ceiling(dHi / dStep - 0.000001) * dStep
         End If
@@ -107,7 +107,7 @@ Partial Public Class XYChartNETCtl
                 .dMin = dFirst : .dMax = dFirst + (.xNumMajorTicks - 1) * dStep
             End If
         End With
-        If Not bFreezeScale Then dMin = r.dAbsMin : dMax = r.dAbsMax
+        If Not bFreezeScale And Not bManual Then dMin = r.dAbsMin : dMax = r.dAbsMax
         Return r
     End Function
 
