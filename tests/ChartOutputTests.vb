@@ -125,7 +125,7 @@ Public Class ChartOutputTests
             Dim doc As PrintDocument = CType(Member(f.Chart, "PrintDocument"), PrintDocument)
             Dim pages As Integer = 0
             AddHandler doc.PrintPage, Sub(s, e) pages += 1
-            Member(f.Chart, "m_PrintSettings").ShowDialog = False
+            f.Chart.PrintSettings.ShowDialog = False
             f.Chart.PrintChart()
             Assert.Equal(1, pages)
             Assert.Empty(f.Dialogs)

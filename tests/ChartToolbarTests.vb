@@ -174,7 +174,7 @@ Public Class ChartToolbarTests
             Assert.Equal({"x", "y0"}, scrolls)
 
             ' Scrollbars.HorizontalVisible hides the horizontal bar.
-            GetType(XYChartNETCtl).GetProperty("m_Scrollbars", AnyInstance).GetValue(c).HorizontalVisible = False
+            c.Scrollbars.HorizontalVisible = False
             f.Pump(100)
             Assert.False(hs.Visible)
             Assert.True(vs.Visible)

@@ -221,6 +221,20 @@ Partial Public Class XYChartNETCtl
         End Get
     End Property
 
+    <Description("Determines whether the scroll bars show after a zoom."), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)> _
+    Public ReadOnly Property Scrollbars() As C_Scrollbar
+        Get
+            Return m_Scrollbars
+        End Get
+    End Property
+
+    <Description("Determines the margins, orientation, copies and document name of a printed chart."), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)> _
+    Public ReadOnly Property PrintSettings() As C_PrintSettings
+        Get
+            Return m_PrintSettings
+        End Get
+    End Property
+
     <Description("Determines how errors are logged and displayed."), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)> _
     Public ReadOnly Property LogEvent() As C_LogEvent
         Get
