@@ -16,6 +16,7 @@ Partial Public Class XYChartNETCtl
     ''' of the span becomes 250,000,000. Fractions above about 2.147 no longer fit an Integer, and
     ''' the conversion throws.
     ''' </summary>
+    Private Const cSCROLLBARFACTOR As Double = 1000000000.0
     Friend WithEvents HScroll1 As HScrollBar
 #End Region
 

@@ -10,13 +10,6 @@ Partial Public Class XYChartNETCtl
 #Region "Form Variables/Constants"
 
 #Region "Define scroll bar factors to handle doubles"
-    ''' <summary>
-    ''' Scrollbar units across a scale's full absolute range, small enough for the Integer scrollbar
-    ''' properties.
-    ''' </summary>
-    ''' <summary>
-    ''' Integer.MaxValue, the upper bound for SmallChange.
-    ''' </summary>
 #End Region
 
 #End Region

@@ -7,10 +7,6 @@ Imports System.ComponentModel
 Partial Public Class XYChartNETCtl
     Inherits System.Windows.Forms.UserControl
 
-    ''' <summary>
-    ''' Scroll values are read as the fraction Value / cSCROLLBARFACTOR of a scale's absolute range,
-    ''' so the scrollbars are expected to span 0 to this value.
-    ''' </summary>
 
 
 #Region " LogEvent Properties"

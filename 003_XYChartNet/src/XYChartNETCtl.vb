@@ -137,7 +137,6 @@ Partial Public Class XYChartNETCtl
 
     Const cDATETIMEMAXALLOWEDVALUE As Double = 999999.99999
     Const cAUTOSCALEFACTOR As Double = 0.05
-    Const cSCROLLBARFACTOR As Double = 1000000000
     Const cZOOMOUTALLFACTOR As Integer = 1
     ''' <summary>
     ''' This equals Integer.MaxValue, 2,147,483,647. Adding 1 to it in an Integer expression
