@@ -343,8 +343,6 @@ Partial Public Class XYChartNETCtl
         For i = 0 To m_NumProfiles - 1
             ClearProfileData(i)
         Next
-        m_Row = 0
-        m_Column = 0
         CalcAbsXY = True
     End Sub
 
