@@ -58,7 +58,7 @@ Partial Public Class XYChartNETCtl
     ' counts the major ticks, 0 for limits it cannot scale. The pixel fields are left to the callers.
     Private Function fnGraphScale(ByVal bLog As Boolean, ByVal bDateTime As Boolean, ByVal bFreezeScale As Boolean, _
         ByVal dPrevScale As Double, ByRef dMin As Double, ByRef dMax As Double, ByVal dScaleInterval As Double, _
-        ByVal iNumMajDivs As Integer, Optional ByVal bManual As Boolean = False) As typSCALERESULTS
+        ByVal iNumMajDivs As Integer, ByVal bManual As Boolean) As typSCALERESULTS
         Dim r As typSCALERESULTS, dLo As Double, dHi As Double, dStep As Double, dBase As Double, dFirst As Double
         Dim aSteps() As Double, i As Integer
         If Not (dMax > dMin) Or Double.IsInfinity(dMax - dMin) Or (bLog And dMin <= 0) Or iNumMajDivs < 1 Then Return r
