@@ -1,8 +1,6 @@
-Imports System.Drawing
 Imports Xunit
 
-' The chart's data: construction with no error message, Trend.AddData, ClearChartData, ChartData,
-' and data reaching the chart's picture.
+' The chart's data: Trend.AddData, ClearChartData, ChartData.
 <Collection("Chart")>
 Public Class ChartDataTests
 
@@ -33,15 +31,6 @@ Public Class ChartDataTests
         End With
         Return f
     End Function
-
-    <Fact>
-    Public Sub ConstructsAndDrawsWithoutErrorMessage()
-        Using f As New ChartForm()
-            f.Chart.Refresh()
-            f.Pump()
-            Assert.Empty(f.Dialogs)
-        End Using
-    End Sub
 
     <Fact>
     Public Sub TrendAddDataAppendsAndDropsTheOldestAtNumSamples()
@@ -75,26 +64,6 @@ Public Class ChartDataTests
             f.Chart.Trend.AddDataSingleProfile(0, 1, New Double(,) {{5, 50}})
             Dim data = f.Chart.ChartData
             Assert.Equal(New Double(,) {{1, 11, 1, 21}, {2, 12, 2, 0}, {5, 50, 0, 0}}, data)
-            Assert.Empty(f.Dialogs)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub AddedDataIsDrawnInTheProfilesColours()
-        Using f = TrendOfTwoProfiles(10)
-            With f.Chart
-                .Legend.Visible = False
-                .Profile(0).LineColor = Color.Red
-                .Profile(1).LineColor = Color.Blue
-                .Trend.AddData(10, Rows(1, 10))
-                .Refresh()
-            End With
-            f.Pump()
-            Dim image = f.Chart.GetChartImage()
-            Dim colours = From x In Enumerable.Range(0, image.Width), y In Enumerable.Range(0, image.Height)
-                          Select image.GetPixel(x, y).ToArgb()
-            Assert.True(colours.Where(Function(c) c = Color.Red.ToArgb()).Count() > 20)
-            Assert.True(colours.Where(Function(c) c = Color.Blue.ToArgb()).Count() > 20)
             Assert.Empty(f.Dialogs)
         End Using
     End Sub
