@@ -122,6 +122,19 @@ Public Class ChartScaleTests
     End Sub
 
     <Fact>
+    Public Sub TrendShowsTheLastDisplayLengthOfX()
+        Using f = Drawn(Sub(c)
+                            c.Trend.Enable = True
+                            c.Trend.DisplayLength = 30
+                        End Sub)
+            Dim rx = Results(f.Chart, "typXScale", 0)
+            Assert.InRange(R(rx, "dAbsMin"), 60.0, 70.0)
+            Assert.InRange(R(rx, "dAbsMax"), 100.0, 110.0)
+            Assert.Empty(f.Dialogs)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MinEqualToMaxOrAboveItIsMended()
         Using f = Drawn(Sub(c)
                             c.NumYScales = 2
