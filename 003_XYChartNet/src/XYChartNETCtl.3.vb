@@ -146,13 +146,8 @@ Partial Public Class XYChartNETCtl
         End With
 
         'Enumerate LegendDisplay array so that each (profile) subelement is defined for each Y-scale
-        ReDim LegendDisplay(0 To m_NumYScales - 1)
-        For i = 0 To m_NumYScales - 1
-            ReDim LegendDisplay(i).Profile(0 To m_NumProfiles - 1)
-        Next
-
         ' One row per profile plus one per Y scale, which gives 2 rows with the defaults.
-        ReDim LegendRow(0 To m_NumProfiles + m_NumYScales - 1)
+        SizeLegendArrays()
 
         With m_CrossHairs
             .Color = Color.Red
