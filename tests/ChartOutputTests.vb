@@ -174,9 +174,9 @@ Public Class ChartOutputTests
         Using f As New ChartForm()
             Try
                 f.Chart.LogEvent.Enable = True
-                f.Chart.GetYStackIndex(-1)
+                f.Chart.GetYStackIndex(1)
                 Dim log As New EventLog("XYChartNET")
-                Assert.Contains(log.Entries.Cast(Of EventLogEntry), Function(en) en.Message.Contains("(GetYStackIndex) Invalid YScaleIndex (-1)"))
+                Assert.Contains(log.Entries.Cast(Of EventLogEntry), Function(en) en.Message.Contains("(GetYStackIndex) Invalid YScaleIndex (1)"))
                 ' DisplayErrorMsg (on by default) shows the message too.
                 Assert.Equal(1, f.Dialogs.Count)
                 f.Chart.LogEvent.Clear()

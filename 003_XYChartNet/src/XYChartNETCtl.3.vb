@@ -814,7 +814,7 @@ Partial Public Class XYChartNETCtl
 
         ' An invalid index is logged and the function returns 0, the same value it returns when
         ' stacking is off.
-        If YScaleIndex < 0 Or YScaleIndex > m_NumYScales Then
+        If YScaleIndex < 0 Or YScaleIndex >= m_NumYScales Then
             gstrErrMsg = "Invalid YScaleIndex (" & YScaleIndex & ")"
             m_LogEvent.ErrLogging("GetYStackIndex", gstrErrMsg, EventLogEntryType.Error)
             Exit Function
