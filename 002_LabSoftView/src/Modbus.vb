@@ -71,9 +71,11 @@ Public Class Modbus
     Public Function ReadRow() As Double(,)
         Dim row(0, 2 * ActDevice.Processes.Count - 1) As Double
         Dim time As Double = Now.ToOADate()
+        ' Asked once, so that a row is either all values or all gaps.
+        Dim offLine As Boolean = m_Link.IsOffLine(ActDevice.SlaveID)
         For i As Integer = 0 To ActDevice.Processes.Count - 1
             row(0, 2 * i) = time
-            If m_Link.IsOffLine(ActDevice.SlaveID) Then
+            If offLine Then
                 row(0, 2 * i + 1) = FormPlot.NULL_VALUE
             Else
                 row(0, 2 * i + 1) = m_Registers(i)(0)
