@@ -84,7 +84,7 @@ Module ModbusDevice
             Case 12 : rate = 4800
             Case 13 : rate = 9600
             Case 14 : rate = 19200
-            Case 15 : rate = CInt(IIf(t(35) > 0, 115200 \ Math.Max(1, CInt(t(35))), 38400))
+            Case 15 : rate = If(t(35) > 0, 115200 \ t(35), 38400)
             Case &H1001 : rate = 57600
             Case &H1002 : rate = 115200
             Case &H1003 : rate = 230400
