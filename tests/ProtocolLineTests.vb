@@ -15,9 +15,7 @@ Public Class ProtocolLineTests
         Public Prot As Protocol
 
         Public Sub New(ByVal port As Integer, ByVal line As String, Optional ByVal id As Integer = 1)
-            Device = Process.Start(New ProcessStartInfo("mono", "ModbusDevice.exe COM" & port & " . " & id & " " & line) With {
-                .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
-            Device.StandardOutput.ReadLine() ' "ready" once the link is made
+            Device = StartDevice(port, line, id)
             Prot = New Protocol(New ProtocolSettings(port, rcvTimeout_ms:=50))
         End Sub
 
@@ -34,6 +32,16 @@ Public Class ProtocolLineTests
             Device.WaitForExit()
         End Sub
     End Class
+
+    ''' <summary>
+    ''' The device stand-in as slave id on COMn at the given line settings, once its link is made.
+    ''' </summary>
+    Friend Shared Function StartDevice(ByVal port As Integer, ByVal line As String, ByVal id As Integer) As Process
+        Dim device As Process = Process.Start(New ProcessStartInfo("mono", "ModbusDevice.exe COM" & port & " . " & id & " " & line) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+        device.StandardOutput.ReadLine() ' "ready" once the link is made
+        Return device
+    End Function
 
     Private Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal ms As Integer = 2000) As Boolean
         Dim sw As Stopwatch = Stopwatch.StartNew()

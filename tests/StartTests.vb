@@ -13,10 +13,7 @@ Public Class StartTests
     End Sub
 
     Private Shared Function StartDevice(ByVal port As Integer) As Diagnostics.Process
-        Dim device As Diagnostics.Process = Diagnostics.Process.Start(New ProcessStartInfo("mono", "ModbusDevice.exe COM" & port & " . " & Start.ActDevice.SlaveID & " 9600 8N1") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
-        device.StandardOutput.ReadLine() ' "ready" once the link is made
-        Return device
+        Return ProtocolLineTests.StartDevice(port, "9600 8N1", Start.ActDevice.SlaveID)
     End Function
 
     <Fact>
