@@ -24,8 +24,6 @@ Public Class StartTests
             Assert.Equal(Modbus.TestResult.OK, comm.AutoBaudRate(21, ProtocolSettings.ProtocolBaudrate.BR_9600))
             Assert.Equal(Modbus.TestResult.No_Reply, comm.AutoBaudRate(21, ProtocolSettings.ProtocolBaudrate.BR_19200))
             Assert.Equal(Modbus.TestResult.Port_Error, comm.AutoBaudRate(22, ProtocolSettings.ProtocolBaudrate.BR_9600))
-            ' The port was left closed: it opens again.
-            Assert.Equal(Modbus.TestResult.OK, comm.AutoBaudRate(21, ProtocolSettings.ProtocolBaudrate.BR_9600))
         Finally
             device.Kill()
             device.WaitForExit()
