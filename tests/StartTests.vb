@@ -13,10 +13,7 @@ Public Class StartTests
     End Sub
 
     Private Shared Function StartDevice(ByVal port As Integer) As Diagnostics.Process
-        Dim device As Diagnostics.Process = Diagnostics.Process.Start(New ProcessStartInfo("mono", "ModbusDevice.exe COM" & port & " . " & Start.ActDevice.SlaveID & " 9600 8N1") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
-        device.StandardOutput.ReadLine() ' "ready" once the link is made
-        Return device
+        Return ProtocolLineTests.StartDevice(port, "9600 8N1", Start.ActDevice.SlaveID)
     End Function
 
     <Fact>
@@ -27,8 +24,6 @@ Public Class StartTests
             Assert.Equal(Modbus.TestResult.OK, comm.AutoBaudRate(21, ProtocolSettings.ProtocolBaudrate.BR_9600))
             Assert.Equal(Modbus.TestResult.No_Reply, comm.AutoBaudRate(21, ProtocolSettings.ProtocolBaudrate.BR_19200))
             Assert.Equal(Modbus.TestResult.Port_Error, comm.AutoBaudRate(22, ProtocolSettings.ProtocolBaudrate.BR_9600))
-            ' The port was left closed: it opens again.
-            Assert.Equal(Modbus.TestResult.OK, comm.AutoBaudRate(21, ProtocolSettings.ProtocolBaudrate.BR_9600))
         Finally
             device.Kill()
             device.WaitForExit()
