@@ -49,6 +49,7 @@ Public Class FormPlot
             ' handled below to write the tab-separated file.
             If ActViewMdl.ExportEnabled Then
                 .Toolbar.Buttons.ExportDataDelimiter = ";"
+                .Toolbar.Buttons.ExportDataToolTipText = My.Resources.Messages.ExportDataToFile
                 .OverrideExportDataButton = True
             Else
                 .OverrideExportDataButton = False
