@@ -210,13 +210,22 @@ Public Class ChartToolbarTests
                 c.DrawToBitmap(bmp, New Rectangle(0, 0, c.Width, c.Height))
                 Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(p1.Left + 50, p1.Top + p1.Height - 5).ToArgb())
             End Using
+            ' An arrow key moves it one pixel. The key message goes the way the message loop takes
+            ' it: pre-processing (where dialog keys move the focus), then the window procedure.
+            c.Focus()
+            Dim key As Message = Message.Create(c.Handle, &H100, New IntPtr(Keys.Left), IntPtr.Zero)
+            If c.PreProcessControlMessage(key) <> PreProcessControlState.MessageProcessed Then
+                GetType(Control).GetMethod("WndProc", AnyInstance).Invoke(c, {key})
+            End If
+            f.Pump(100)
+            Assert.Equal(CDbl(p1.Left + 49), CDbl(Field(c, "XCrossHair")))
 
             ' Off by the button, on and off again: no drift.
             ClickButton(f, 0)
             c.SetCrosshairsMode(True)
             c.SetCrosshairsMode(False)
             f.Pump(100)
-            Assert.Equal({"on", "move", "off", "on", "off"}, log)
+            Assert.Equal({"on", "move", "move", "off", "on", "off"}, log)
             Assert.Equal(p0, Plot(c))
             Assert.Equal(legend0, Area(c, "LegendView"))
             Assert.Empty(f.Dialogs)

@@ -456,6 +456,17 @@ Partial Public Class XYChartNETCtl
     End Sub
 
     ''' <summary>
+    ''' With crosshairs on, the arrow keys are input keys, so they reach XYChartNETCtl_KeyDown
+    ''' instead of moving the focus.</summary>
+    Protected Overrides Function IsInputKey(ByVal keyData As Keys) As Boolean
+        Select Case keyData
+            Case Keys.Left, Keys.Right, Keys.Up, Keys.Down
+                If CrosshairsSelect Then Return True
+        End Select
+        Return MyBase.IsInputKey(keyData)
+    End Function
+
+    ''' <summary>
     ''' Arrow keys move the crosshair one pixel at a time, limited to the plot edges. Up and Down
     ''' are limited to the stack last used by the mouse (LastYIndex).
     ''' </summary>
