@@ -6,15 +6,17 @@ Imports Xunit
 ''' <summary>
 ''' A shown form holding one XYChartNETCtl (docked to fill it), for the chart tests; run them under
 ''' Xvfb. Pump lets queued paints and timers run. The control reports errors in message boxes:
-''' any that opens while the form lives is closed and its caption and text kept in Dialogs, so a
-''' test can check there was none. Classes using it join the "Chart" collection, which runs its
-''' tests one at a time.
+''' any that opens while the form lives is closed (or given to Answer) and its caption and text
+''' kept in Dialogs, so a test can check there was none. Classes using it join the "Chart"
+''' collection, which runs its tests one at a time.
 ''' </summary>
 Public Class ChartForm
     Inherits Form
 
     Public ReadOnly Chart As XYChartNETCtl
     Public ReadOnly Dialogs As New List(Of String)
+    ''' <summary>When set, a dialog is handed to it to be answered, instead of being closed.</summary>
+    Public Answer As Action(Of Form)
     Private WithEvents Watch As New Timer With {.Interval = 50}
 
     Public Sub New(Optional ByVal width As Integer = 600, Optional ByVal height As Integer = 400)
@@ -42,7 +44,7 @@ Public Class ChartForm
                 ' Mono's message box keeps its text in a private field.
                 Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 Dialogs.Add(f.Text & ": " & If(text Is Nothing, "", text.GetValue(f)))
-                f.Close()
+                If Answer Is Nothing Then f.Close() Else Answer(f)
             End If
         Next
     End Sub

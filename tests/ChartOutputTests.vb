@@ -117,44 +117,64 @@ Public Class ChartOutputTests
     End Sub
 
     <Fact>
-    Public Sub PrintThroughThePdfQueueYieldsAPage()
+    Public Sub PageSetupKeepsWhatTheDialogChose()
+        Using f As New ChartForm()
+            f.Answer = Sub(d)
+                           CType(d.Controls.Find("radio_landscape", True)(0), RadioButton).Checked = True
+                           For Each m In {"left:10", "top:20", "right:30", "bottom:40"}
+                               d.Controls.Find("textbox_" & m.Split(":"c)(0), True)(0).Text = m.Split(":"c)(1)
+                           Next
+                           CType(d.AcceptButton, Button).PerformClick()
+                       End Sub
+            CallPrivate(f.Chart, "PageSetup")
+            With f.Chart.PrintSettings
+                Assert.Equal(XYChartNETCtl.PrintOrientationOptions.poLandscape, .Orientation)
+                Assert.Equal({39, 78, 118, 157}, {.LeftMargin, .TopMargin, .RightMargin, .BottomMargin})
+            End With
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintAndPreviewInAnyOrderGoToThePrinterAndTheScreen()
         Dim pdfDir As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
         Directory.CreateDirectory(pdfDir)
         Dim before As New HashSet(Of String)(Directory.GetFiles(pdfDir))
         Using f As ChartForm = NewChart()
-            Dim doc As PrintDocument = CType(Member(f.Chart, "PrintDocument"), PrintDocument)
+            Dim c As XYChartNETCtl = f.Chart
+            Dim doc As PrintDocument = CType(Member(c, "PrintDocument"), PrintDocument)
             Dim pages As Integer = 0
             AddHandler doc.PrintPage, Sub(s, e) pages += 1
-            f.Chart.PrintSettings.ShowDialog = False
-            f.Chart.PrintChart()
-            Assert.Equal(1, pages)
-            Assert.Empty(f.Dialogs)
+            ' The preview is drawn as soon as it is shown; the print dialog is answered with OK.
+            Dim preview As PrintPreviewDialog = CType(Member(c, "PrintPreviewDialog"), PrintPreviewDialog)
+            AddHandler preview.Shown, Sub() preview.PrintPreviewControl.Refresh()
+            f.Answer = Sub(d) If d Is preview Then d.Close() Else CType(d.AcceptButton, Button).PerformClick()
+            c.PrintSettings.Orientation = XYChartNETCtl.PrintOrientationOptions.poLandscape
+            CallPrivate(c, "PrintPreview")
+            CallPrivate(c, "PrintPreview")
+            c.PrintChart()
+            CallPrivate(c, "PrintPreview")
+            c.PrintSettings.ShowDialog = False
+            c.PrintChart()
+            CallPrivate(c, "PrintPreview")
+            Assert.Equal(6, pages)
+            Assert.Equal(5, f.Dialogs.Count)
         End Using
-        Dim pdf As String = Nothing
+        ' The two prints, and nothing from the previews, reach the PDF queue: one landscape page each.
+        Dim pdfs() As String = {}
         Dim stopAt As Date = Now.AddSeconds(30)
-        Do While pdf Is Nothing AndAlso Now < stopAt
+        Do While pdfs.Length < 2 AndAlso Now < stopAt
             Threading.Thread.Sleep(250)
-            pdf = Directory.GetFiles(pdfDir, "*.pdf").FirstOrDefault(Function(p) Not before.Contains(p))
+            pdfs = Directory.GetFiles(pdfDir, "*.pdf").Where(Function(p) Not before.Contains(p)).ToArray()
         Loop
-        Assert.NotNull(pdf)
-        Threading.Thread.Sleep(500)
-        Dim pdfText As String = IO.File.ReadAllText(pdf, System.Text.Encoding.ASCII)
-        Assert.Equal(1, Regex.Matches(pdfText, "/Type\s*/Page\b(?!s)").Count)
-    End Sub
-
-    <Fact>
-    Public Sub PrintPreviewRendersThePage()
-        Using f As ChartForm = NewChart()
-            Dim doc As PrintDocument = CType(Member(f.Chart, "PrintDocument"), PrintDocument)
-            Dim pages As Integer = 0
-            AddHandler doc.PrintPage, Sub(s, e) pages += 1
-            ' The preview is drawn as soon as it is shown (ChartForm then closes it).
-            Dim dlg As PrintPreviewDialog = CType(Member(f.Chart, "PrintPreviewDialog"), PrintPreviewDialog)
-            AddHandler dlg.Shown, Sub() dlg.PrintPreviewControl.Refresh()
-            CallPrivate(f.Chart, "PrintPreview")
-            Assert.Equal(1, pages)
-            Assert.Equal(1, f.Dialogs.Count)
-        End Using
+        Threading.Thread.Sleep(3000)
+        pdfs = Directory.GetFiles(pdfDir, "*.pdf").Where(Function(p) Not before.Contains(p)).ToArray()
+        Assert.Equal(2, pdfs.Length)
+        For Each pdf As String In pdfs
+            Dim pdfText As String = IO.File.ReadAllText(pdf, System.Text.Encoding.ASCII)
+            Assert.Equal(1, Regex.Matches(pdfText, "/Type\s*/Page\b(?!s)").Count)
+            Dim box As Match = Regex.Match(pdfText, "/MediaBox\s*\[\s*0 0 (\d+) (\d+)")
+            Assert.True(CInt(box.Groups(1).Value) > CInt(box.Groups(2).Value), "landscape page")
+        Next
     End Sub
 
     <Fact>

@@ -18,9 +18,9 @@ Partial Public Class XYChartNETCtl
             gstrErrLastAction = "PageSetupDialog"
             If PageSetupDialog.ShowDialog(Me) = DialogResult.OK Then
                 gstrErrLastAction = "Copy page settings"
-                ' Each assignment raises PrintSettingsChange, which applies the settings to the
-                ' print document again; the values are the ones it already holds.
-                With PrintDocument.DefaultPageSettings
+                ' Each assignment raises PrintSettingsChange, which applies the print settings to the
+                ' print document again, so the dialog's values are read from a copy taken first.
+                With CType(PrintDocument.DefaultPageSettings.Clone(), PageSettings)
                     m_PrintSettings.LeftMargin = .Margins.Left
                     m_PrintSettings.RightMargin = .Margins.Right
                     m_PrintSettings.TopMargin = .Margins.Top
@@ -69,6 +69,8 @@ Partial Public Class XYChartNETCtl
                 If PrintDialog.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
             End If
             gstrErrLastAction = "Print"
+            ' A preview or the print dialog may have left its own controller on the document.
+            PrintDocument.PrintController = New StandardPrintController
             PrintDocument.Print()
         Catch ex As Exception
             m_LogEvent.ErrHandling("PrintChart", ex.Message, gstrErrLastAction, gbPrevErrEncountered)
