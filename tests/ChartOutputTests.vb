@@ -9,8 +9,9 @@ Imports Xunit
 
 ''' <summary>
 ''' The chart's output (jobs X6 to X10): save image, export data, print and print preview, the
-''' about box, the error log. A dialog is not answered: the test runs the code that follows it,
-''' or lets ChartForm close it (Cancel) where only the path to it is checked.
+''' about box, the error log. The page setup and print dialogs are answered with their OK buttons
+''' (ChartForm.Answer); other dialogs are not: the test runs the code that follows one, or lets
+''' ChartForm close it where only the path to it is checked.
 ''' </summary>
 <Collection("Chart")>
 Public Class ChartOutputTests
@@ -118,6 +119,7 @@ Public Class ChartOutputTests
 
     <Fact>
     Public Sub PageSetupKeepsWhatTheDialogChose()
+        ' Landscape and margins of 10, 20, 30 and 40 mm (hundredths of an inch in PrintSettings).
         Using f As New ChartForm()
             f.Answer = Sub(d)
                            CType(d.Controls.Find("radio_landscape", True)(0), RadioButton).Checked = True
