@@ -279,7 +279,8 @@ Public Class FormPlot
                 End If
             End If
         Next
-        ' Until a non-null value arrives, the extremes keep their starting sentinels from Load.
+        ' Until a non-null value arrives, the extremes keep their starting sentinels from Load, the
+        ' range is negative and the Y axis keeps the range it was given in Load.
         Dim rangeValue As Double = maxStoredValue - minStoredValue
         ' The X axis starts at the plot's start time until NUM_SAMPLES seconds (5000) have passed.
         ' After that the left edge slides so only the last 5000 seconds are shown.
@@ -294,8 +295,10 @@ Public Class FormPlot
         ' The Y axis covers every value seen since the form loaded, padded by 1% of the range but
         ' never less than 1. With a minimum of 20 and a maximum of 80, the padding is 1 (0.6 is
         ' below 1), so the axis spans 19 to 81. A range of 500 gives a padding of 5.
-        XyChart.YAxis(0).Scale.ScaleManualMin = minStoredValue - (Math.Max((rangeValue * 0.01), 1))
-        XyChart.YAxis(0).Scale.ScaleManualMax = maxStoredValue + (Math.Max((rangeValue * 0.01), 1))
+        If rangeValue >= 0 Then
+            XyChart.YAxis(0).Scale.ScaleManualMin = minStoredValue - (Math.Max((rangeValue * 0.01), 1))
+            XyChart.YAxis(0).Scale.ScaleManualMax = maxStoredValue + (Math.Max((rangeValue * 0.01), 1))
+        End If
         XyChart.Trend.AddData(1, data, XYChartNet.XYChartNETCtl.AppendOpts.aoAppendToEnd)
         XyChart.Refresh()
     End Sub
