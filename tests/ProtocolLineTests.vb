@@ -1,3 +1,4 @@
+Imports System.Runtime.InteropServices
 Imports Protocollo
 Imports Xunit
 
@@ -58,6 +59,23 @@ Public Class ProtocolLineTests
     Private Shared Function Sent(ByVal t As Task, Optional ByVal ms As Integer = 200) As Boolean
         Dim last As Long = t.LastReqTime
         Return WaitFor(Function() t.LastReqTime <> last, ms)
+    End Function
+
+    <DllImport("libc")> Private Shared Function readlink(ByVal path As String, ByVal buf As Byte(), ByVal size As IntPtr) As IntPtr
+    End Function
+
+    Private Shared Function LinkTarget(ByVal path As String) As String
+        Dim buf(255) As Byte
+        Dim n As Integer = readlink(path, buf, New IntPtr(buf.Length)).ToInt32
+        Return Text.Encoding.ASCII.GetString(buf, 0, Math.Max(n, 0))
+    End Function
+
+    ''' <summary>
+    ''' True when this process holds COMn's pseudo-terminal open.
+    ''' </summary>
+    Private Shared Function PortOpenHere(ByVal port As Integer) As Boolean
+        Dim pts As String = LinkTarget(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "COM" & port))
+        Return IO.Directory.GetFiles("/proc/self/fd").Any(Function(fd) LinkTarget(fd) = pts)
     End Function
 
     <Fact>
@@ -243,6 +261,68 @@ Public Class ProtocolLineTests
             b.Prot.Settings = New ProtocolSettings(18, ProtocolSettings.ProtocolFormat.F_7_E_2, ProtocolSettings.ProtocolBaudrate.BR_460800, rcvTimeout_ms:=50)
             b.Prot.StartProtocol()
             Assert.True(WaitFor(Function() regs(0) = 10))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub P9_LoopServesAnEmptyOrClearedListALonePriorityTaskAndTasksAddedLater()
+        Using b As New Bench(19, "57600 8N1")
+            ' Started with no task.
+            b.Prot.StartProtocol()
+            Threading.Thread.Sleep(50)
+            Assert.True(b.Prot.IsAlive)
+            ' The only task, first disabled, is the priority task.
+            Dim p As New Task(1, Task.TaskType.Read_Regs, 10, New Short(0) {}, 0, "P")
+            b.Prot.AddTask(p)
+            Threading.Thread.Sleep(50)
+            b.Prot.SetPriorityTask(p)
+            p.Enabled = True
+            Assert.True(Sent(p, 1000))
+            ' All tasks cleared while running, then one added.
+            b.Prot.ResetPriorityTask()
+            b.Prot.ClearTasks()
+            Threading.Thread.Sleep(50)
+            Assert.True(b.Prot.IsAlive)
+            Assert.True(Sent(b.Add(1, Task.TaskType.Read_Regs, 20, New Short(0) {})))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub P10_ReadOfMoreThan100RegistersFillsTheFirst100OfCallersArray()
+        Using b As New Bench(20, "57600 8N1")
+            Dim regs(149) As Short
+            b.Add(1, Task.TaskType.Read_Regs, 1000, regs)
+            b.Prot.StartProtocol()
+            Assert.True(WaitFor(Function() regs(99) = 1099))
+            Assert.Equal(1000S, regs(0))
+            Assert.Equal(0S, regs(100))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub P11_SettingsChangedWhileRunningCloseTheOldPortAndPollOnTheNewOne()
+        Using b As New Bench(41, "57600 8N1")
+            Dim other As Process = StartDevice(42, "19200 8N1", 1)
+            Try
+                Dim regs() As Short = {-1}
+                b.Add(1, Task.TaskType.Read_Regs, 10, regs)
+                b.Prot.StartProtocol()
+                Assert.True(WaitFor(Function() regs(0) = 10))
+                Assert.True(PortOpenHere(41))
+                b.Prot.DisableAllTasks()
+                Threading.Thread.Sleep(50) ' the exchange under way ends
+                b.Prot.Settings = New ProtocolSettings(42, ProtocolSettings.ProtocolFormat.F_8_N_1, ProtocolSettings.ProtocolBaudrate.BR_19200, rcvTimeout_ms:=50)
+                Assert.False(PortOpenHere(41))
+                Assert.True(PortOpenHere(42))
+                regs(0) = -1
+                b.Prot.EnableAllTasks()
+                Assert.True(WaitFor(Function() regs(0) = 10))
+                b.Prot.StopProtocol()
+                Assert.False(PortOpenHere(42))
+            Finally
+                other.Kill()
+                other.WaitForExit()
+            End Try
         End Using
     End Sub
 

@@ -113,11 +113,14 @@ Public Class Protocol
             Return m_Settings
         End Get
         Set(ByVal Value As ProtocolSettings)
+            ' An open port is closed by StopProtocol and the protocol started again on a new port
+            ' object built from the new settings; a closed one is opened by the next StartProtocol.
+            Dim wasOpen As Boolean = m_CommPort.IsOpen
+            If wasOpen Then StopProtocol()
             m_Settings = Value
-            ' A new port object is built from the new settings; only the next StartProtocol opens
-            ' it.
             m_CommPort = New IO.Ports.SerialPort
             SetComm(m_Settings.CommPort, m_Settings.Baudrate, m_Settings.Format)
+            If wasOpen Then StartProtocol()
         End Set
     End Property
 
@@ -346,36 +349,47 @@ Public Class Protocol
         Dim index As Integer = m_TaskIndex
         Dim tempTask As Task
 
-        Do
+        ' The caller's thread adds and removes tasks under the same lock.
+        SyncLock m_Tasks
 
-            ' Round robin: the index advances one step and wraps from the last element to 0. The
-            ' scan stops when the index returns to its value on entry, and it returns Nothing if
-            ' no task qualified.
-            m_TaskIndex = CInt(IIf(m_TaskIndex < m_Tasks.Count - 1, m_TaskIndex + 1, 0))
+            If m_Tasks.Count = 0 Then Return Nothing
 
-            tempTask = CType(m_Tasks(m_TaskIndex), Task)
+            ' An index outside the list (-1 after StartProtocol, or past the end after removals)
+            ' counts as the last element, so the scan below still stops after one round.
+            If index < 0 OrElse index >= m_Tasks.Count Then index = m_Tasks.Count - 1
 
-            ' The priority task is never picked by the normal rotation; NextTask schedules it
-            ' separately.
-            If tempTask Is m_PriorityTask Then
-                tempTask = Nothing
-                Continue Do
+            Do
 
-            ElseIf m_StopOffLineSlaves AndAlso Me(tempTask.ID) Then
-                tempTask = Nothing
-                Continue Do
-            ElseIf tempTask.Enabled AndAlso ElMinTime(tempTask) Then
+                ' Round robin: the index advances one step and wraps from the last element to 0. The
+                ' scan stops when the index returns to its value on entry, and it returns Nothing if
+                ' no task qualified.
+                m_TaskIndex = CInt(IIf(m_TaskIndex < m_Tasks.Count - 1, m_TaskIndex + 1, 0))
 
-                tempTask.Status = Task.TaskStatus.Ready
-                Exit Do
+                tempTask = CType(m_Tasks(m_TaskIndex), Task)
 
-            Else
+                ' The priority task is never picked by the normal rotation; NextTask schedules it
+                ' separately.
+                If tempTask Is m_PriorityTask Then
+                    tempTask = Nothing
+                    Continue Do
 
-                tempTask = Nothing
+                ElseIf m_StopOffLineSlaves AndAlso Me(tempTask.ID) Then
+                    tempTask = Nothing
+                    Continue Do
+                ElseIf tempTask.Enabled AndAlso ElMinTime(tempTask) Then
 
-            End If
+                    tempTask.Status = Task.TaskStatus.Ready
+                    Exit Do
 
-        Loop While m_TaskIndex <> index
+                Else
+
+                    tempTask = Nothing
+
+                End If
+
+            Loop While m_TaskIndex <> index
+
+        End SyncLock
         Return tempTask
 
     End Function
@@ -638,7 +652,9 @@ Public Class Protocol
     '' /// Add new task
     '' /// </summary>
     Public Sub AddTask(ByVal task As Task)
-        m_Tasks.Add(task)
+        SyncLock m_Tasks
+            m_Tasks.Add(task)
+        End SyncLock
 
     End Sub
 
@@ -648,7 +664,9 @@ Public Class Protocol
     Public Sub RemoveTask(ByVal index As Integer)
         If (index >= 0 AndAlso index < m_Tasks.Count) Then
 
-            m_Tasks.RemoveAt(index)
+            SyncLock m_Tasks
+                m_Tasks.RemoveAt(index)
+            End SyncLock
         End If
 
     End Sub
@@ -659,7 +677,9 @@ Public Class Protocol
     Public Sub RemoveTask(ByVal task As Task)
         If (m_Tasks.Contains(task)) Then
 
-            m_Tasks.Remove(task)
+            SyncLock m_Tasks
+                m_Tasks.Remove(task)
+            End SyncLock
         End If
 
     End Sub
@@ -668,7 +688,9 @@ Public Class Protocol
     '' /// Remove all tasks
     '' /// </summary>
     Public Sub ClearTasks()
-        m_Tasks.Clear()
+        SyncLock m_Tasks
+            m_Tasks.Clear()
+        End SyncLock
 
     End Sub
 

@@ -33,9 +33,9 @@ Public Class Task
     'Nel pacchetto viene inviato sempre il primo indirizzo del blocco che vogliamo leggere o scrivere, ma in s_StartAddress possiamo specificare un altro indirizzo 
     Private m_StartAddress As Integer
     ''' <summary>
-    ''' Keeps the start address exactly as passed to the constructor, sign included. The
-    ''' StartAddress getter returns this, while its setter changes only m_StartAddress, which is the
-    ''' value put in the frames.
+    ''' Keeps the start address exactly as passed to the constructor or the StartAddress setter,
+    ''' sign included. The StartAddress getter returns this, while m_StartAddress holds its absolute
+    ''' value, which is put in the frames.
     ''' </summary>
     Private s_StartAddress As Integer
     'Lunghezza dei dati ricevuti (in byte)
@@ -95,6 +95,7 @@ Public Class Task
         Set(ByVal value As Integer)
             ' Math.Abs throws OverflowException for Integer.MinValue.
             m_StartAddress = Math.Abs(value)
+            s_StartAddress = value
         End Set
     End Property
 
@@ -181,7 +182,8 @@ Public Class Task
         Select Case type
             Case TaskType.Read_Regs, TaskType.ReadOnce_Regs
                 'risposta a richiesta lettura 1 reg 06 04 01 0A 25 54 EB 37
-                m_ReplyLenght = 5 + (m_SrcDestArea.Length * 2)
+                ' At most 100 registers are read, as ReadPacket asks.
+                m_ReplyLenght = 5 + (Math.Min(m_SrcDestArea.Length, 100) * 2)
             ' The write reply echoes ID, function, start and count (2 bytes each) plus the CRC,
             ' which makes 8 bytes. ReadWrite_Regs stays at 0 here and is set by ReadWritePacket.
             Case TaskType.Write_Regs, TaskType.WriteOnce_Regs
@@ -248,12 +250,8 @@ Public Class Task
         Dim crc As Integer
 
         'Dimensioni massime dell'array su cui eseguire l'operazione: 200 byte
-        If m_SrcDestArea.Length > 100 Then
-            ' ReDim Preserve allocates a new 100-element array, so from here on the task no longer
-            ' shares the caller's array and GetData fills the copy. The cap also keeps the count
-            ' within byte 5, with a zero high byte.
-            ReDim Preserve m_SrcDestArea(99)
-        End If
+        ' Only the count is capped at 100 registers, which also keeps it within byte 5, with a zero
+        ' high byte; GetData fills the first 100 elements of the caller's array.
 
         'pacchetto per la richiesta di lettura di dati:
         'Address Function Start(hi) Start(lo) Count(hi) Count(lo) ...
@@ -269,7 +267,7 @@ Public Class Task
         'Parametro fisso a 0x00 in righe con parametro size < 0xFF
         pacchetto(4) = 0
         'Indica il numero, in byte, dei contenuti richiesti
-        pacchetto(5) = CByte(m_SrcDestArea.Length)
+        pacchetto(5) = CByte(Math.Min(m_SrcDestArea.Length, 100))
         'Pacchetto per i controlli errore (Cyclical Redundancy Check)
         crc = CalcolaCRC16(pacchetto, 6)
         'Invia prima byte meno significativo e poi quello pi significativo
@@ -423,9 +421,9 @@ Public Class Task
 
 
                 ' Registers start at offset 3, after ID, function and byte count, and the reply
-                ' must carry one register per array element. The Short shift drops high bits
-                ' without overflow, so bytes FF FE decode to -2.
-                For i As Integer = 0 To m_SrcDestArea.Length - 1
+                ' carries one register per array element, up to 100. The Short shift drops high
+                ' bits without overflow, so bytes FF FE decode to -2.
+                For i As Integer = 0 To Math.Min(m_SrcDestArea.Length, 100) - 1
                     'Unisce due byte in una word
                     m_SrcDestArea(CInt(i)) = (CType(data(3 + i * 2), Short) << _
                         8) + data(4 + i * 2)
