@@ -15,14 +15,18 @@ Public Class ChartToolbarTests
 
     Private Const AnyInstance As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
 
-    ''' <summary>A form whose chart holds y = x / 2 for x = 0..99, laid out and drawn.</summary>
-    Private Shared Function NewChart() As ChartForm
+    ''' <summary>
+    ''' A form whose chart holds y = x / 2 for x = first..first + 99, laid out and drawn; setup, if
+    ''' given, runs on the chart before the data goes in.
+    ''' </summary>
+    Private Shared Function NewChart(Optional ByVal first As Integer = 0, Optional ByVal setup As Action(Of XYChartNETCtl) = Nothing) As ChartForm
         Dim f As New ChartForm(700, 450)
         Dim d(99, 1) As Double
         For r As Integer = 0 To 99
-            d(r, 0) = r : d(r, 1) = r / 2
+            d(r, 0) = first + r : d(r, 1) = (first + r) / 2
         Next
         f.Chart.Profile(0).Label = "half"
+        If setup IsNot Nothing Then setup(f.Chart)
         ' Data goes in through the trend; off again, so a Refresh leaves the toolbar state alone.
         f.Chart.Trend.Enable = True
         f.Chart.Trend.DisplayLength = 100
@@ -179,6 +183,41 @@ Public Class ChartToolbarTests
             Assert.False(hs.Visible)
             Assert.True(vs.Visible)
             Assert.Empty(f.Dialogs)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DraggingALogScaleMovesItsHiddenScrollBar()
+        ' With the bars hidden a drag on a scale pans that scale alone; its bar, hidden or not,
+        ' must follow. A bar's value / 1E9 is the share of the whole range, in decades, left of
+        ' the X window or above the Y window.
+        Using f As ChartForm = NewChart(1, Sub(ch)
+                                               ch.Scrollbars.HorizontalVisible = False
+                                               ch.Scrollbars.VerticalVisible = False
+                                               ch.XAxis(0).Scale.ScaleType = XYChartNETCtl.ScaleTypes.stLog
+                                               ch.YAxis(0).Scale.ScaleType = XYChartNETCtl.ScaleTypes.stLog
+                                               ch.XAxis(0).Scale.ScaleMode = XYChartNETCtl.ScaleModes.smManual
+                                               ch.XAxis(0).Scale.ScaleManualMin = 1
+                                               ch.XAxis(0).Scale.ScaleManualMax = 1000
+                                               ch.YAxis(0).Scale.ScaleMode = XYChartNETCtl.ScaleModes.smManual
+                                               ch.YAxis(0).Scale.ScaleManualMin = 0.1
+                                               ch.YAxis(0).Scale.ScaleManualMax = 1000
+                                           End Sub)
+            Dim c As XYChartNETCtl = f.Chart
+            Dim hs As HScrollBar = c.Controls.OfType(Of HScrollBar).Single()
+            Dim vs As VScrollBar = CType(CType(Field(c, "VScrollArray"), ArrayList)(0), VScrollBar)
+            Dim x0 As Double() = Range(c, "typXScale"), y0 As Double() = Range(c, "typYScale")
+            Dim x1 As Double() = ZoomBox(f), y1 As Double() = Range(c, "typYScale")
+            Dim xs As Rectangle = Area(c, "XScaleNLabel"), ys As Rectangle = Area(c, "YScaleNLabel")
+            Drag(c, New Point(xs.Left + xs.Width \ 2, xs.Top + 5), New Point(xs.Left + xs.Width \ 2 - 60, xs.Top + 5))
+            Drag(c, New Point(ys.Left + 5, ys.Top + ys.Height \ 2), New Point(ys.Left + 5, ys.Top + ys.Height \ 2 + 40))
+            f.Pump(100)
+            Dim x2 As Double() = Range(c, "typXScale"), y2 As Double() = Range(c, "typYScale")
+            Assert.True(x2(0) > x1(0) AndAlso y2(1) > y1(1), "X " & x1(0) & " to " & x2(0) & ", Y " & y1(1) & " to " & y2(1))
+            Dim share As Double = Math.Log10(x2(0) / x0(0)) / Math.Log10(x0(1) / x0(0))
+            Assert.InRange(hs.Value / 1000000000.0, share - 0.005, share + 0.005)
+            share = Math.Log10(y0(1) / y2(1)) / Math.Log10(y0(1) / y0(0))
+            Assert.InRange(vs.Value / 1000000000.0, share - 0.005, share + 0.005)
         End Using
     End Sub
 

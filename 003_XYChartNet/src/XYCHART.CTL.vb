@@ -705,6 +705,9 @@ Partial Public Class XYChartNETCtl
                     MinX(XScaleIndex) = AbsMinX(XScaleIndex)
                     MaxX(XScaleIndex) = Math.Pow(10, Math.Log10(MinX(XScaleIndex)) + xRange)
                 End If
+                ' The new window in decades, for the scroll bar the caller sets.
+                MinLogX(XScaleIndex) = Math.Log10(MinX(XScaleIndex))
+                MaxLogX(XScaleIndex) = Math.Log10(MaxX(XScaleIndex))
             Else
                 xRange = MaxX(XScaleIndex) - MinX(XScaleIndex)
 
@@ -782,6 +785,8 @@ Partial Public Class XYChartNETCtl
                     MinY(YScaleIndex) = AbsMinY(YScaleIndex)
                     MaxY(YScaleIndex) = Math.Pow(10, Math.Log10(MinY(YScaleIndex)) + (yRange))
                 End If
+                MinLogY(YScaleIndex) = Math.Log10(MinY(YScaleIndex))
+                MaxLogY(YScaleIndex) = Math.Log10(MaxY(YScaleIndex))
             Else
 
                 yRange = MaxY(YScaleIndex) - MinY(YScaleIndex)
