@@ -110,9 +110,19 @@ Public Class ChartScaleTests
 
     <Fact>
     Public Sub ManualLimitsAreHonoured()
-        ' The ends stay where they are set, between ticks.
-        Using f = Drawn(Sub(c) Manual(c.YAxis(0).Scale, 19, 81))
-            Dim ry = Results(f.Chart, "typYScale", 0)
+        ' The ends stay where they are set, between ticks, whatever factor profile 1's own axes have.
+        Using f = Drawn(Sub(c)
+                            c.NumXScales = 2
+                            c.NumYScales = 2
+                            c.Profile(1).XScale = 1
+                            c.Profile(1).YScale = 1
+                            c.XAxis(1).Scale.ScaleFactor = 10
+                            c.YAxis(1).Scale.ScaleFactor = 10
+                            Manual(c.XAxis(0).Scale, 0, 100)
+                            Manual(c.YAxis(0).Scale, 19, 81)
+                        End Sub)
+            Dim rx = Results(f.Chart, "typXScale", 0), ry = Results(f.Chart, "typYScale", 0)
+            Assert.Equal(100.0, R(rx, "dAbsMax"))
             Assert.Equal(19.0, R(ry, "dAbsMin"))
             Assert.Equal(81.0, R(ry, "dAbsMax"))
             Dim l = Labels(f.Chart, "typYScale", 0)
