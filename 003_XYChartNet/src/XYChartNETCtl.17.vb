@@ -111,7 +111,7 @@ Partial Public Class XYChartNETCtl
                                 End If
                             End If
                         Next intX
-                    ElseIf .Value = .Maximum Then
+                    ElseIf .Value >= .Maximum - .LargeChange + 1 Then
                         For intX = 0 To intNumScales
                             gstrErrLastAction = "(At max) Set min and max X for index " & CStr(intX)
                             If XLogScale(intX) = True Then

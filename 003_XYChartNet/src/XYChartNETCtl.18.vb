@@ -192,7 +192,7 @@ Partial Public Class XYChartNETCtl
             ' Data reaches the TrendDataAdded handlers only when Enable is True. Otherwise the
             ' call is logged and the data is dropped.
             If mvarEnabled Then
-                RaiseEvent TrendDataAdded(NumSamples, DataToAddArray, AppendOpts.aoAppendToEnd)
+                RaiseEvent TrendDataAdded(NumSamples, DataToAddArray, appendOpt)
             Else
                 m_LogEvent.ErrLogging("C_Trend.AddData", _
                     "Trend.Enable must first be set to TRUE.  Trend.AddData values not set.", _
@@ -205,7 +205,7 @@ Partial Public Class XYChartNETCtl
                             ByVal DataToAddArray As Object, Optional ByVal appendOpt As AppendOpts = AppendOpts.aoAppendToEnd)
             If mvarEnabled Then
                 RaiseEvent TrendDataAddedSingleProfile(idxProfile, NumSamples, DataToAddArray, _
-                        AppendOpts.aoAppendToEnd)
+                        appendOpt)
             Else
                 m_LogEvent.ErrLogging("C_Trend.AddDataSingleProfile", _
                     "Trend.Enable must first be set to TRUE.  Trend.AddDataSingleProfile values not set.", _
@@ -508,9 +508,10 @@ Public Class C_Line
                         End If
                     Next
                     'At min
-                ElseIf VScrollArray(Index).Value = VScrollArray(Index).Maximum Then
-                    ' At Maximum the pinning is reversed: scales go to their lower bound, or to
-                    ' their upper bound when inverted.
+                ElseIf VScrollArray(Index).Value >= VScrollArray(Index).Maximum - VScrollArray(Index).LargeChange + 1 Then
+                    ' At the bottom, Maximum - LargeChange + 1 (the most a drag reaches), the
+                    ' pinning is reversed: scales go to their lower bound, or to their upper bound
+                    ' when inverted.
                     For i = StartScale To EndScale
                         gstrErrLastAction = "(At min) Set min and max Y for scale index " & i
                         If YLogScale(i) Then

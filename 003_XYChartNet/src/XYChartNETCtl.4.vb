@@ -646,6 +646,11 @@ Partial Public Class XYChartNETCtl
             XScalePanStarted = False
             YScalePanStarted = False
 
+            ' The zoom box above reused XPosInUC and YPosInUC for its corners; the events report
+            ' the release point.
+            XPosInUC = e.X
+            YPosInUC = e.Y
+
             ' Only one MouseUp event is raised, in the order plot, y-scale, x-scale, legend. A
             ' point found in the plot area is therefore reported as a plot click even if a scale
             ' test also matched.
