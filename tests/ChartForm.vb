@@ -38,6 +38,24 @@ Public Class ChartForm
         Loop While Now < stopAt
     End Sub
 
+    ''' <summary>
+    ''' Turns Y stacking on with one stack for each count given, holding that many Y scales in
+    ''' turn, and an equal share of the height each. The control has no public switch for it, so the fields
+    ''' its layout reads are set, and a vertical scroll bar is added for each stack.
+    ''' </summary>
+    Public Sub StackY(ByVal ParamArray numYScales() As Integer)
+        Const Inst As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim t As Type = GetType(XYChartNETCtl)
+        t.GetField("m_YStacking", Inst).SetValue(Chart, True)
+        t.GetField("m_NumYStacks", Inst).SetValue(Chart, numYScales.Length)
+        t.GetMethod("AddVScrollControlArray", Inst).Invoke(Chart, Nothing)
+        Dim stacks = CType(t.GetField("m_YStack", Inst).GetValue(Chart), XYChartNETCtl.C_YStack())
+        For i As Integer = 0 To numYScales.Length - 1
+            stacks(i).NumYScales = numYScales(i)
+            stacks(i).HeightPercentage = 100 \ numYScales.Length
+        Next
+    End Sub
+
     Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f IsNot Me AndAlso f.Modal Then

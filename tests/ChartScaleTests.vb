@@ -6,7 +6,8 @@ Imports Xunit
 
 ''' <summary>
 ''' The scales of a drawn chart: two profiles of known data, the curve's pixels where the scales put
-''' them, auto and manual limits, log and date-time tick labels, and the limits the control mends.
+''' them, auto and manual limits, log and date-time tick labels, the limits the control mends, and
+''' the layout of Y stacks.
 ''' Scale results are read from the control's typXScale/typYScale, tick labels through its own
 ''' FormatTickValue.
 ''' </summary>
@@ -161,6 +162,23 @@ Public Class ChartScaleTests
     End Sub
 
     <Fact>
+    Public Sub TinyStepsGetTheirDecimals()
+        ' A step of 1E-05 or 5E-06 is written in exponent form; labels keep its decimals.
+        Using f = Drawn(Sub(c)
+                            Manual(c.YAxis(0).Scale, 0, 0.00004)
+                            c.YAxis(0).Scale.ScaleInterval = 0.00001
+                        End Sub)
+            Assert.Equal({"0", "1E-05", "2E-05", "3E-05", "4E-05"}, Labels(f.Chart, "typYScale", 0))
+        End Using
+        Using f = Drawn(Sub(c)
+                            Manual(c.YAxis(0).Scale, 0, 0.00001)
+                            c.YAxis(0).Scale.ScaleInterval = 0.000005
+                        End Sub)
+            Assert.Equal({"0", "5E-06", "1E-05"}, Labels(f.Chart, "typYScale", 0))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub LogScaleTicksAreDecades()
         Using f = Drawn(Sub(c)
                             c.YAxis(0).Scale.ScaleType = ScaleTypes.stLog
@@ -168,6 +186,39 @@ Public Class ChartScaleTests
                         End Sub)
             Assert.Equal({"1", "10", "100", "1000"}, Labels(f.Chart, "typYScale", 0))
             Assert.Empty(f.Dialogs)
+        End Using
+    End Sub
+
+    ' The plot of a Y stack, as the stack reports it.
+    Private Shared Function StackPlot(ByVal c As XYChartNETCtl, ByVal i As Integer) As Rectangle
+        Dim s = CType(GetType(XYChartNETCtl).GetField("m_YStack", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(c), C_YStack())(i)
+        Return New Rectangle(s.Left, s.Top, s.Width, s.Height)
+    End Function
+
+    <Fact>
+    Public Sub StacksAreLaidOutByTheirOwnScales()
+        ' Stacks of 2, 1, 1 and 1 y scales, stack 0 with a large tick font: the gap over stack 2
+        ' is what stack 1 and stack 2 overhang (xScaleOffset less xLabelOffset below stack 1,
+        ' xScaleOffset above stack 2).
+        Using f = Drawn(Sub(c)
+                            c.NumYScales = 5
+                            c.YAxis(0).Scale.TicksFont = New Font(FontFamily.GenericSansSerif, 24)
+                            CType(c.Parent, ChartForm).StackY(2, 1, 1, 1)
+                        End Sub)
+            Dim p1 = StackPlot(f.Chart, 1), p2 = StackPlot(f.Chart, 2)
+            Dim o1 = Fld(Scale(f.Chart, "typYScale", 2), "Properties"), o2 = Fld(Scale(f.Chart, "typYScale", 3), "Properties")
+            Assert.Equal(CInt(Fld(o1, "xScaleOffset")) - CInt(Fld(o1, "xLabelOffset")) + CInt(Fld(o2, "xScaleOffset")), p2.Top - p1.Bottom)
+            Assert.Empty(f.Dialogs)
+        End Using
+        ' Stacks asking for 3 y scales of 2: the third is dropped, with no message box (whose
+        ' message loop would lay the chart out again inside the first layout).
+        Using f = Drawn(Sub(c)
+                            c.NumYScales = 2
+                            c.LogEvent.DisplayErrorMsg = False
+                            CType(c.Parent, ChartForm).StackY(1, 1, 1)
+                        End Sub)
+            Dim p0 = StackPlot(f.Chart, 0), p1 = StackPlot(f.Chart, 1)
+            Assert.True(p0.Height > 50 And p1.Top > p0.Bottom And p1.Bottom > p1.Top + 50, "stacks " & p0.ToString() & " " & p1.ToString())
         End Using
     End Sub
 

@@ -233,6 +233,31 @@ Public Class ChartToolbarTests
     End Sub
 
     <Fact>
+    Public Sub CrosshairsMoveEveryYStackAlike()
+        ' Two Y stacks, the legend on the left: the legend widens for the Y value and every plot
+        ' moves right by as much, and back.
+        Using f As ChartForm = NewChart()
+            Dim c As XYChartNETCtl = f.Chart
+            c.NumYScales = 2
+            f.StackY(1, 1)
+            c.Legend.Position = XYChartNETCtl.RLPositionOptions.rlLeft
+            c.Crosshairs.YCoordInLegend = True
+            c.Refresh()
+            f.Pump()
+            Dim stacks = CType(Field(c, "m_YStack"), XYChartNETCtl.C_YStack())
+            Dim left0 As Integer = stacks(0).Left
+            For Each mode As Boolean In {True, False}
+                c.SetCrosshairsMode(mode)
+                f.Pump(100)
+                Assert.Equal(If(mode, left0 + CInt(Field(c, "LegendProfValWidth")), left0), stacks(0).Left)
+                Assert.Equal(stacks(0).Left, stacks(1).Left)
+                Assert.Equal(stacks(0).Width, stacks(1).Width)
+            Next
+            Assert.Empty(f.Dialogs)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ClicksOnThePlotScalesAndLegendRaiseTheirEvents()
         Using f As ChartForm = NewChart()
             Dim c As XYChartNETCtl = f.Chart

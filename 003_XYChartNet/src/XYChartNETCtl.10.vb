@@ -431,7 +431,7 @@ Partial Public Class XYChartNETCtl
                                 If PixelY2 < PixelY Then
                                     YTemp = PixelY
                                     PixelY = PixelY2
-                                    PixelY2 = YTemp - 1
+                                    PixelY2 = YTemp
                                 End If
 
                                 ' A bar that collapses to zero width or height in pixels is

@@ -50,13 +50,12 @@ Partial Public Class XYChartNETCtl
                     dTickInc = typScale.Results.dScale * (10 ^ (iLogDiv * typScale.Results.dLogScale))
                 End If
 
-                ' The separator is tested before "E-", so the exponent branch only sees strings
-                ' such as "1E-07", which gives 7 + 1 = 8. Separator case: "0.25" gives 4 - 2 + 1 =
-                ' 3.
-                If InStr(CStr(dTickInc), strDecimalSeparator) > 0 Then
-                    CalcNumDec = Len(CStr(dTickInc)) - (InStr(CStr(dTickInc), strDecimalSeparator)) + 1
-                ElseIf InStr(CStr(dTickInc), "E-") > 0 Then
+                ' "E-" is tested before the separator, so text such as "1E-07" or "2.5E-07" is
+                ' counted by its exponent, 7 + 1 = 8. Separator case: "0.25" gives 4 - 2 + 1 = 3.
+                If InStr(CStr(dTickInc), "E-") > 0 Then
                     CalcNumDec = CDbl(Mid(CStr(dTickInc), InStr(CStr(dTickInc), "E-") + 2)) + 1
+                ElseIf InStr(CStr(dTickInc), strDecimalSeparator) > 0 Then
+                    CalcNumDec = Len(CStr(dTickInc)) - (InStr(CStr(dTickInc), strDecimalSeparator)) + 1
                 ElseIf dTickInc <= 10 Then
                     CalcNumDec = 1
                 Else
@@ -66,7 +65,7 @@ Partial Public Class XYChartNETCtl
                 ' The Double logarithm is rounded on assignment to Integer. For example, dScale 5
                 ' gives 0.7, which rounds to 1; dScale 0.2 gives -0.7, which rounds to -1.
                 iLogValue = System.Math.Log10(typScale.Results.dScale)
-                If iLogValue >= -6 Then
+                If iLogValue >= -6 And InStr(CStr(typScale.Results.dScale), "E-") = 0 Then
                     If InStr(CStr(typScale.Results.dScale), strDecimalSeparator) = 0 Then
                         ' A scale with no separator gets no decimals once the rounded exponent
                         ' exceeds 1. For example, 100 gives 0 decimals and 5 gives 1.
@@ -79,8 +78,9 @@ Partial Public Class XYChartNETCtl
                         CalcNumDec = Len(CStr(typScale.Results.dScale)) - (InStr(CStr(typScale.Results.dScale), strDecimalSeparator)) + 1
                     End If
                 Else
-                    ' When the rounded exponent is below -6 the count is 1 minus the exponent, so
-                    ' dScale 1E-07 gives 8.
+                    ' When the rounded exponent is below -6, or the text is in exponent form (CStr
+                    ' writes 1E-05 and smaller so), the count is 1 minus the exponent, so dScale
+                    ' 1E-07 gives 8 and 1E-05 gives 6.
                     CalcNumDec = 1 - iLogValue
                 End If
             End If

@@ -163,6 +163,7 @@ Partial Public Class XYChartNETCtl
             If Me.LegendScrollbar.Visible Then
                 DrawScrollBar(g, Me.LegendScrollbar, False)
             End If
+            g.Dispose()
             ' The returned bitmap is the gMemImage field itself. The next capture assigns
             ' gMemImage a new clone.
             Return gMemImage
@@ -198,6 +199,7 @@ Partial Public Class XYChartNETCtl
             If Me.LegendScrollbar.Visible Then
                 DrawScrollBar(g, Me.LegendScrollbar, False)
             End If
+            g.Dispose()
         Catch ex As Exception
             m_LogEvent.ErrHandling("CaptureChartImage", ex.Message, gstrErrLastAction, gbPrevErrEncountered)
             If Not gbPrevErrEncountered Then gbPrevErrEncountered = True

@@ -116,6 +116,7 @@ Partial Public Class XYChartNETCtl
                 ''''Set the default max offsets for this Y Scale
                 ''''Need to account for the label and the scale
                 xScaleOffset = 1.05 * varTicksFont.Height / 2
+                xLabelSize = 0
 
                 ' The tick offset is half the tick font height plus 5%. A 16-pixel tick font gives
                 ' 8.4, which rounds to 8 when stored as an Integer.

@@ -88,6 +88,12 @@ Partial Public Class XYChartNETCtl
                     If numYScalesCumulative >= m_NumYScales Then
                         m_NumYStacks = idx
                         numYStackMax = m_NumYStacks - 1
+                        ' The dropped stacks no longer count: the last visible stack is the
+                        ' highest visible one kept, and with none kept both indices are 0.
+                        Do While LastYStackIndex > numYStackMax OrElse (LastYStackIndex > 0 AndAlso Not ArrYStacks(LastYStackIndex))
+                            LastYStackIndex = LastYStackIndex - 1
+                        Loop
+                        If FirstYStackIndex > LastYStackIndex Then FirstYStackIndex = LastYStackIndex
                         gstrErrMsg = "YStack's cumulative number of yscales exceeds NumYScales.  NumYStacks changed to " & m_NumYStacks & "."
                         m_LogEvent.ErrLogging("PosSizeObjects", gstrErrMsg, EventLogEntryType.Error)
                         Exit For
@@ -349,7 +355,7 @@ Partial Public Class XYChartNETCtl
 
                         ArrGapSpacing(idx) = stackGap
                         gap = gap + stackGap
-                        prevYStackIdx = idx
+                        prevYStackIdx = curYStackIdx
                     End If
                 Next idx
             End If

@@ -227,9 +227,10 @@ Versions:   Select Case 0
             ' stacks stay aligned with the first one.
             If drawOpt = RedrawGridNPlotOptions.optCrossHairsSelect Or drawOpt = RedrawGridNPlotOptions.optCrossHairsUnSelect Then
                 If m_YStacking = True Then
-                    'Set all the Stacks equal to the width, top and height of the first
+                    'Set all the Stacks equal to the left and width of the first
                     'Stacked Y Axis
                     For j = FirstYStackIndex + 1 To LastYStackIndex
+                        GraphPicture(j).Left = GraphPicture(FirstYStackIndex).Left
                         GraphPicture(j).Width = GraphPicture(FirstYStackIndex).Width
                     Next j
                     For i = 0 To m_NumYStacks - 1
