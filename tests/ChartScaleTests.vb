@@ -193,8 +193,11 @@ Public Class ChartScaleTests
         Using f = Drawn(Sub(c)
                             c.YAxis(0).Scale.ScaleType = ScaleTypes.stLog
                             Manual(c.YAxis(0).Scale, 0.3, 7000)
+                            c.XAxis(0).Scale.ScaleType = ScaleTypes.stLog
+                            Manual(c.XAxis(0).Scale, 1, 100)
                         End Sub)
             Assert.Equal({"1", "10", "100", "1000"}, Labels(f.Chart, "typYScale", 0))
+            Assert.Equal({"1", "10", "100"}, Labels(f.Chart, "typXScale", 0))
             Assert.Empty(f.Dialogs)
         End Using
     End Sub

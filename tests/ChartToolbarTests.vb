@@ -218,6 +218,7 @@ Public Class ChartToolbarTests
             Assert.InRange(hs.Value / 1000000000.0, share - 0.005, share + 0.005)
             share = Math.Log10(y0(1) / y2(1)) / Math.Log10(y0(1) / y0(0))
             Assert.InRange(vs.Value / 1000000000.0, share - 0.005, share + 0.005)
+            Assert.Empty(f.Dialogs)
         End Using
     End Sub
 

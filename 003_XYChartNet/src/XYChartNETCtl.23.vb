@@ -151,6 +151,8 @@ Partial Public Class XYChartNETCtl
                 Return Format(Date.FromOADate(dValue), .Properties.tDateTimeFormat)
             ElseIf .Properties.tNumericFormat = cNUMERICAUTOFORMAT Then
                 If Math.Abs(dValue) < .Results.dScale * 0.000000001 Then dValue = 0
+                ' GenerateXLogScale sizes its labels before a log scale's first results: no step to count decimals by yet.
+                If .Properties.bLog And .Results.dLogScale = 0 Then Return CStr(dValue)
                 Return CStr(Math.Round(dValue, Math.Min(15, Math.Max(0, CalcNumDec(dValue, typScale)))))
             End If
             Return Format(dValue, .Properties.tNumericFormat)
