@@ -278,12 +278,12 @@ Public Class ProtocolLineTests
             b.Prot.SetPriorityTask(p)
             p.Enabled = True
             Assert.True(Sent(p, 1000))
-            ' All tasks cleared while running, then one added.
-            b.Prot.ResetPriorityTask()
+            ' All tasks cleared while running, the priority task with them, then one added.
             b.Prot.ClearTasks()
             Threading.Thread.Sleep(50)
             Assert.True(b.Prot.IsAlive)
             Assert.True(Sent(b.Add(1, Task.TaskType.Read_Regs, 20, New Short(0) {})))
+            Assert.False(Sent(p, 300))
         End Using
     End Sub
 

@@ -665,6 +665,8 @@ Public Class Protocol
         If (index >= 0 AndAlso index < m_Tasks.Count) Then
 
             SyncLock m_Tasks
+                ' A removed task is no longer served as the priority task either.
+                If m_Tasks(index) Is m_PriorityTask Then m_PriorityTask = Nothing
                 m_Tasks.RemoveAt(index)
             End SyncLock
         End If
@@ -678,6 +680,7 @@ Public Class Protocol
         If (m_Tasks.Contains(task)) Then
 
             SyncLock m_Tasks
+                If task Is m_PriorityTask Then m_PriorityTask = Nothing
                 m_Tasks.Remove(task)
             End SyncLock
         End If
@@ -689,6 +692,7 @@ Public Class Protocol
     '' /// </summary>
     Public Sub ClearTasks()
         SyncLock m_Tasks
+            m_PriorityTask = Nothing
             m_Tasks.Clear()
         End SyncLock
 
