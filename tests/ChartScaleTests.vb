@@ -186,6 +186,13 @@ Public Class ChartScaleTests
                         End Sub)
             Assert.Equal({"0", "5E-06", "1E-05"}, Labels(f.Chart, "typYScale", 0))
         End Using
+        ' A mantissa's own decimals count too.
+        Using f = Drawn(Sub(c)
+                            Manual(c.YAxis(0).Scale, 0, 0.0000375)
+                            c.YAxis(0).Scale.ScaleInterval = 0.0000125
+                        End Sub)
+            Assert.Equal({"0", "1.25E-05", "2.5E-05", "3.75E-05"}, Labels(f.Chart, "typYScale", 0))
+        End Using
     End Sub
 
     <Fact>

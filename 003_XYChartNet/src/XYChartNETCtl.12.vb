@@ -80,8 +80,9 @@ Partial Public Class XYChartNETCtl
                 Else
                     ' When the rounded exponent is below -6, or the text is in exponent form (CStr
                     ' writes 1E-05 and smaller so), the count is 1 minus the exponent, so dScale
-                    ' 1E-07 gives 8 and 1E-05 gives 6.
+                    ' 1E-07 gives 8 and 1E-05 gives 6, plus the mantissa's decimals (1.25E-05 gives 8).
                     CalcNumDec = 1 - iLogValue
+                    If InStr(CStr(typScale.Results.dScale), strDecimalSeparator) > 0 Then CalcNumDec = CalcNumDec + InStr(CStr(typScale.Results.dScale), "E") - InStr(CStr(typScale.Results.dScale), strDecimalSeparator) - 1
                 End If
             End If
         Catch ex As Exception
