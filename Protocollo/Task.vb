@@ -219,7 +219,7 @@ Public Class Task
         For i = 0 To nByte - 1
             'Esegue OR esclusivo tra primo carattere e byte basso del CRC.
             '(I 'nByte' caratteri sono contenuti nell'array 'pacchettoWrite')
-            crc = crc Xor pacchettoWrite(CInt(i))
+            crc = crc Xor pacchettoWrite(i)
             For j = 0 To 7
                 'Verifica stato bit 0
                 'Se = 1 va ai passi 4 e 5
@@ -315,8 +315,8 @@ Public Class Task
         ' is 9 bytes.
         For i As Integer = 0 To nByteDati - 1
             'Divide il valore del dato da inviare in byte pi e meno significativo
-            pacchettoWrite(7 + i * 2) = CByte((m_SrcDestArea(CInt(i)) And &HFFFF) >> 8)
-            pacchettoWrite(8 + i * 2) = CByte(m_SrcDestArea(CInt(i)) And &HFF)
+            pacchettoWrite(7 + i * 2) = CByte((m_SrcDestArea(i) And &HFFFF) >> 8)
+            pacchettoWrite(8 + i * 2) = CByte(m_SrcDestArea(i) And &HFF)
         Next
 
         'Controllo parit CRC
@@ -339,7 +339,7 @@ Public Class Task
 
         'Se il valore di riferimento  uguale a quello in lettura non esegue nulla, 
         'altrimenti trasferisce un valore sulla periferica
-        If m_CfrValue = m_SrcDestArea(CInt(0)) Then
+        If m_CfrValue = m_SrcDestArea(0) Then
 
             ' 8-byte function 03 request for one register; the reply is 5 + 2 = 7 bytes.
             ReDim pacchetto(7)
@@ -388,11 +388,11 @@ Public Class Task
             pacchetto(4) = 0
             ' Indica il numero di registri da inviare
             pacchetto(5) = 1
-            pacchetto(6) = CByte(2)
+            pacchetto(6) = 2
 
             'Divide il valore del dato da inviare in byte pi e meno significativo
-            pacchetto(7) = CByte((m_SrcDestArea(CInt(0)) And &HFFFF) >> 8)
-            pacchetto(8) = CByte(m_SrcDestArea(CInt(0)) And &HFF)
+            pacchetto(7) = CByte((m_SrcDestArea(0) And &HFFFF) >> 8)
+            pacchetto(8) = CByte(m_SrcDestArea(0) And &HFF)
 
             'Controllo parit CRC
             crc = CalcolaCRC16(pacchetto, 9)
@@ -425,23 +425,23 @@ Public Class Task
                 ' bits without overflow, so bytes FF FE decode to -2.
                 For i As Integer = 0 To Math.Min(m_SrcDestArea.Length, 100) - 1
                     'Unisce due byte in una word
-                    m_SrcDestArea(CInt(i)) = (CType(data(3 + i * 2), Short) << _
+                    m_SrcDestArea(i) = (CType(data(3 + i * 2), Short) << _
                         8) + data(4 + i * 2)
                 Next
 
             ElseIf m_Type = TaskType.ReadWrite_Regs Then
                 'Se i dati non sono corretti:
                 'Verifica variazione del valore di riferimento e lo aggiorna se necessario
-                If m_CfrValue = m_SrcDestArea(CInt(0)) Then
+                If m_CfrValue = m_SrcDestArea(0) Then
                     ' The local value is unchanged since the last exchange, so the device value
                     ' becomes both the register and the reference.
-                    m_SrcDestArea(CInt(0)) = (CType(data(3), Short) << _
+                    m_SrcDestArea(0) = (CType(data(3), Short) << _
                         8) + data(4)
-                    m_CfrValue = m_SrcDestArea(CInt(0))
+                    m_CfrValue = m_SrcDestArea(0)
                 Else
                     ' The local value differs from the reference, so storing it as the new
                     ' reference makes the next ReadWritePacket read instead of write.
-                    m_CfrValue = m_SrcDestArea(CInt(0))
+                    m_CfrValue = m_SrcDestArea(0)
                 End If
 
             End If
