@@ -275,8 +275,8 @@ Public Class Protocol
 
         ' Time since this task's last request, in milliseconds, using the same conversion as
         ' ElapsedTime.
-        Dim strDevSecondi As Long = CLng(1000 * (Stopwatch.GetTimestamp() - thisTask.LastReqTime) / Stopwatch.Frequency)
-        Return strDevSecondi > thisTask.MinTime_ms
+        Dim elapsed_ms As Long = CLng(1000 * (Stopwatch.GetTimestamp() - thisTask.LastReqTime) / Stopwatch.Frequency)
+        Return elapsed_ms > thisTask.MinTime_ms
     End Function
 
     Private Sub DisableRWOnce()
