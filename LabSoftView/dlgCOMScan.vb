@@ -3,7 +3,7 @@ Public Class DlgCOMScan
 
     Public Comm As Modbus
     Public Com As Integer = 1
-    Public Baudrate As ProtocolSettings.ProtocolBaudrate = 0
+    Public Baudrate As ProtocolSettings.ProtocolBaudrate = ProtocolSettings.ProtocolBaudrate.BR_2400
 
 
 #Region "comandi pulsanti"
