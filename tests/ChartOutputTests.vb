@@ -8,7 +8,7 @@ Imports XYChartNet
 Imports Xunit
 
 ''' <summary>
-''' The chart's output (jobs X6 to X10): save image, export data, print and print preview, the
+''' The chart's output: save image, export data, print and print preview, the
 ''' about box, the error log. The page setup and print dialogs are answered with their OK buttons
 ''' (ChartForm.Answer); other dialogs are not: the test runs the code that follows one, or lets
 ''' ChartForm close it where only the path to it is checked.

@@ -7,8 +7,8 @@ Imports Xunit
 ''' <summary>
 ''' The toolbar and the mouse on a chart shown under Xvfb, driven through the control's own mouse
 ''' handlers (OnMouseDown/Move/Up, OnClick) at the pixels a user would click: zoom box and zoom
-''' out all (X3), pan and the scroll bars (X4), crosshairs (X5), the events raised to the host and
-''' the toolbar tooltip (X11). Private layout and scale state is read by reflection.
+''' out all, pan and the scroll bars, crosshairs, the events raised to the host and
+''' the toolbar tooltip. Private layout and scale state is read by reflection.
 ''' </summary>
 <Collection("Chart")>
 Public Class ChartToolbarTests

@@ -3,7 +3,7 @@ Imports LabSoftView
 Imports Protocollo
 Imports Xunit
 
-' LabSoftView's start (jobs L1, L2) through the pieces Sub Main joins: the data file, the Modbus
+' LabSoftView's start through the pieces Sub Main joins: the data file, the Modbus
 ' probe, the port scan and the check-box dialog. The device stand-in answers as the data file's
 ' slave at 9600 8N1 on a COMn link of its own in the working folder.
 Public Class StartTests
