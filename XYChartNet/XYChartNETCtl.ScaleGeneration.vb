@@ -51,7 +51,7 @@ Partial Public Class XYChartNETCtl
     ' step (dPrevScale) while the scale is frozen, else the smallest step giving at most iNumMajDivs
     ' divisions: 1-2-5 steps, clock steps (1 s to 1 day) for date-times under a day, whole decades for
     ' logs. An auto scale that is not frozen is widened to the enclosing major ticks and the limits passed
-    ' in are set to what it spans (0.249..2.01 becomes 0..2.5, as SyncAllXScales in XYChartNETCtl.Pan.vb tells);
+    ' in are set to what it spans (0.249..2.01 becomes 0..2.5, as SyncAllXScales tells);
     ' a frozen or manual (bManual) one keeps its limits. In the results, linear: dMin/dMax are the first and last major tick
     ' and dScale the step; log: the same in decades (dLogScale), dLogMin/dLogMax the log10 of the first
     ' and last major tick, and dScale the minor step of the first interval (1 for 1..10). xNumMajorTicks
