@@ -69,7 +69,7 @@ Partial Public Class XYChartNETCtl
         Dim intNumScales As Integer
 
         Try
-            ' Changes made while SetScalesWithNewMinMax positions the bar are ignored here.
+            ' Changes made while SetScrollProps positions the bar are ignored here.
             If bManualSetScrollValue = False Then
                 gstrErrLastAction = ""
                 intNumScales = (m_NumXScales - 1)
@@ -140,7 +140,7 @@ Partial Public Class XYChartNETCtl
                             dblAbsDataWindow = (Math.Log10(AbsMaxX(0)) - Math.Log10(AbsMinX(0)))
                             dblDataWindow = (MaxLogX(0) - MinLogX(0))
                             If XInvertScale(0) = True Then
-                                ' Reverse of the mapping in SetScalesWithNewMinMax:
+                                ' Reverse of the mapping in SetScrollbarRange:
                                 ' Value/cSCROLLBARFACTOR is the fraction of the absolute range
                                 ' before the window.
                                 MaxX(0) = 10 ^ (Math.Log10(AbsMaxX(0)) - ((.Value / cSCROLLBARFACTOR) * dblAbsDataWindow))
