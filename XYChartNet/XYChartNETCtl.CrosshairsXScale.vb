@@ -71,8 +71,8 @@ Partial Public Class XYChartNETCtl
             gstrErrLastAction = ""
 
             ' With zero scales the last index is -1 and the loops below run zero times.
-            xScaleLastIndex = CInt(m_NumXScales - 1)
-            yScaleLastIndex = CInt(m_NumYScales - 1)
+            xScaleLastIndex = m_NumXScales - 1
+            yScaleLastIndex = m_NumYScales - 1
 
             ReDim XScale(xScaleLastIndex)
             ReDim YScale(yScaleLastIndex)
@@ -124,7 +124,7 @@ Partial Public Class XYChartNETCtl
 
                         End If
                         ' determine the number of significant decimals
-                        NumDecimalsX(iXIndex) = CalcNumDec((XValForProfile(iXIndex)), typXScale(iXIndex))
+                        NumDecimalsX(iXIndex) = CalcNumDec(XValForProfile(iXIndex), typXScale(iXIndex))
 
                     End If
 
@@ -256,8 +256,8 @@ Partial Public Class XYChartNETCtl
                         For k = FirstYStackIndex To LastYStackIndex
 
                             If m_YStack(k).Visible Then
-                                YStart = CInt(GraphPicture(k).Top + gPlotBorderThickness)
-                                YEnd = CInt(YStart + gScaleHeight(k))
+                                YStart = GraphPicture(k).Top + gPlotBorderThickness
+                                YEnd = YStart + gScaleHeight(k)
 
                                 ' One segment per visible stacked graph, from its top plus the
                                 ' border down gScaleHeight(k). Hidden graphs and the gaps between
@@ -268,7 +268,7 @@ Partial Public Class XYChartNETCtl
                         Next k
                     Else
                         ' only 1 graph involved
-                        mGraphics.DrawLine(gMyPen, CInt(x), CInt(gScaleTop(0)), CInt(x), CInt(gScaleTop(0) + gScaleHeight(0)))
+                        mGraphics.DrawLine(gMyPen, CInt(x), gScaleTop(0), CInt(x), gScaleTop(0) + gScaleHeight(0))
 
                     End If
                     If .CoordsVisible Then
@@ -287,7 +287,7 @@ Partial Public Class XYChartNETCtl
                                     CoordsWidth = CInt(gScaleGraphics.MeasureString(XScale(iXIndex), typXScale(iXIndex).Properties.ScaleFont).Width)
 
                                     ' Centres the label horizontally on the vertical crosshair.
-                                    XCrossHairLeft = (CInt(CDbl(x) - CDbl(CoordsWidth) / 2.0#))
+                                    XCrossHairLeft = CInt(x - CoordsWidth / 2.0#)
                                     If .Properties.bAlignRightTop Then
                                         ' Top-aligned labels sit 8 px below the label area's top.
                                         ' The others sit 6 px above its bottom edge.
@@ -296,7 +296,7 @@ Partial Public Class XYChartNETCtl
                                         XCrossHairTop = (CoordsTop + CoordsHeight) - (6 + typXScale(iXIndex).Properties.ScaleFont.Height)
                                     End If
 
-                                    XCrossHairHeight = CInt(typXScale(iXIndex).Properties.ScaleFont.Height)
+                                    XCrossHairHeight = typXScale(iXIndex).Properties.ScaleFont.Height
                                     XCrossHairWidth = CoordsWidth
 
                                     ' display backcolor
@@ -326,7 +326,7 @@ Partial Public Class XYChartNETCtl
 
                     ' The horizontal line always spans the full scale width, whatever the
                     ' stacking.
-                    mGraphics.DrawLine(gMyPen, CInt(gScaleLeft), CInt(y), CInt(gScaleLeft + gScaleWidth), CInt(y))
+                    mGraphics.DrawLine(gMyPen, gScaleLeft, CInt(y), gScaleLeft + gScaleWidth, CInt(y))
 
                     If .CoordsVisible Then
 
@@ -373,9 +373,9 @@ Partial Public Class XYChartNETCtl
                                         ' 541 calculate the label height to arrive at the scale height
                                     End If
 
-                                    YCrossHairHeight = CInt(typYScale(iYIndex).Properties.ScaleFont.Height)
+                                    YCrossHairHeight = typYScale(iYIndex).Properties.ScaleFont.Height
                                     ' Centres the label vertically on the horizontal crosshair.
-                                    YCrossHairTop = CInt(CDbl(y) - CDbl(YCrossHairHeight) / 2.0#)
+                                    YCrossHairTop = CInt(y - YCrossHairHeight / 2.0#)
 
                                     YCrossHairWidth = CInt(gScaleGraphics.MeasureString(YScale(iYIndex), typYScale(iYIndex).Properties.ScaleFont).Width)
 
