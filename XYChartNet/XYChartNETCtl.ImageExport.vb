@@ -482,22 +482,19 @@ Partial Public Class XYChartNETCtl
                 With m_Profile(Index)
                     Dim DataIndex As Int64
                     Dim NumSamples As Int64
-                    Dim index2 As Integer
                     NumSamples = .NumSamples
                     Dim xScaleFactor As Double = m_XAxis(.XScale).Scale.ScaleFactor
                     Dim yScaleFactor As Double = m_YAxis(.YScale).Scale.ScaleFactor
-                    index2 = Index
                     For DataIndex = 0 To NumSamples - 1
                         ' m_ChartData must line up with m_Profile by index, since the same index
                         ' reads both. Values are multiplied by the scale factor of the profile's
                         ' own X and Y axes, which converts them to the units shown on the chart.
-                        mDoubleArrayData(DataIndex, Index * 2) = m_ChartData(index2).xData(DataIndex) * xScaleFactor
-                        mDoubleArrayData(DataIndex, Index * 2 + 1) = m_ChartData(index2).yData(DataIndex) * yScaleFactor
+                        mDoubleArrayData(DataIndex, Index * 2) = m_ChartData(Index).xData(DataIndex) * xScaleFactor
+                        mDoubleArrayData(DataIndex, Index * 2 + 1) = m_ChartData(Index).yData(DataIndex) * yScaleFactor
                     Next
                 End With
             Next
-            ChartDataAtScaleFactor = mDoubleArrayData
-            Return ChartDataAtScaleFactor
+            Return mDoubleArrayData
         Catch Ex As Exception
             m_LogEvent.ErrHandling("ChartDataAtScaleFactor", Ex.Message, gstrErrLastAction, gbPrevErrEncountered)
             If Not gbPrevErrEncountered Then gbPrevErrEncountered = True
@@ -523,16 +520,14 @@ Partial Public Class XYChartNETCtl
             Dim tempAbsMin As Double          ' used to pass into CalcNumDec
             Dim NumDec As Integer             ' number of decimal places as calculated
             Dim mString As String = ""     ' the String returned
-            Dim i As Integer
             gstrErrLastAction = ""
             ' If bFormatValue is False, the value is returned as a plain CStr string with no
             ' formatting.
             If getXPos Then     ' Get the X coordinate
 
                 gstrErrLastAction = "get X coordinate for axis " & axisNum
-                i = axisNum
-                tempAbsMax = typXScale(i).Results.dAbsMax
-                tempAbsMin = typXScale(i).Results.dAbsMin
+                tempAbsMax = typXScale(axisNum).Results.dAbsMax
+                tempAbsMin = typXScale(axisNum).Results.dAbsMin
 
                 If XLogScale(axisNum) Then
 
@@ -601,9 +596,8 @@ Partial Public Class XYChartNETCtl
                 ' With stacking, each Y axis has its own band, with its own top and height.
                 ' Without stacking, every Y axis shares band 0.
                 If m_YStacking Then scaleIndex = ArrYScalesYStack(axisNum)
-                i = axisNum
-                tempAbsMax = typYScale(i).Results.dAbsMax
-                tempAbsMin = typYScale(i).Results.dAbsMin
+                tempAbsMax = typYScale(axisNum).Results.dAbsMax
+                tempAbsMin = typYScale(axisNum).Results.dAbsMin
 
                 If YLogScale(axisNum) Then
 

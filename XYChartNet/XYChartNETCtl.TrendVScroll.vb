@@ -446,7 +446,7 @@ Public Class C_Line
                 Dim n As Integer, i As Integer
                 Dim StackModIndex As Integer
                 Dim scaleRange As Double, delMinMax As Double
-                Dim EndScale As Integer, StartScale As Integer, idxScale As Integer
+                Dim EndScale As Integer, StartScale As Integer
                 Dim idxVScrollCurrentValue As Double
                 Dim LogAbsScaleRange As Double
                 n = m_NumYScales - 1
@@ -455,11 +455,10 @@ Public Class C_Line
                 ' MinY and MaxY start from each scale's Results values. Scales outside the group
                 ' keep these values and are written back unchanged below.
                 For i = 0 To n
-                    idxScale = i
-                    MinY(i) = typYScale(idxScale).Results.dAbsMin
-                    MaxY(i) = typYScale(idxScale).Results.dAbsMax
-                    MinLogY(i) = typYScale(idxScale).Results.dLogAbsMin
-                    MaxLogY(i) = typYScale(idxScale).Results.dLogAbsMax
+                    MinY(i) = typYScale(i).Results.dAbsMin
+                    MaxY(i) = typYScale(i).Results.dAbsMax
+                    MinLogY(i) = typYScale(i).Results.dLogAbsMin
+                    MaxLogY(i) = typYScale(i).Results.dLogAbsMax
                 Next i
 
                 'If stacking is on
@@ -679,12 +678,11 @@ nextScale:
                 gstrErrLastAction = "Update min/max"
                 ' All scales are written back, including those outside the group.
                 For i = 0 To n
-                    idxScale = i
-                    typYScale(idxScale).Properties.dMin = MinY(i)
-                    typYScale(idxScale).Properties.dMax = MaxY(i)
+                    typYScale(i).Properties.dMin = MinY(i)
+                    typYScale(i).Properties.dMax = MaxY(i)
                     ' The freeze flag stays True through GenerateYScale and the redraw. It is
                     ' cleared only after RedrawGridsNPlot returns.
-                    typYScale(idxScale).Properties.bFreezeScale = True
+                    typYScale(i).Properties.bFreezeScale = True
                     GenerateYScale(i)
                 Next i
 
