@@ -776,7 +776,7 @@ Partial Public Class XYChartNETCtl
                     ' ScaleEnd 4, 4 divisions gives iEnd 4 + Fix(-1) = 3. A non-positive scroll
                     ' bound makes Log10 non-finite and CInt throws.
                     iStart = CInt(-1.0# + (Math.Log10(.Properties.dMinScroll) - ScaleBeg) / MajorTickVal)
-                    iEnd = CInt(xNumMajDivs + Fix((Math.Log10(.Properties.dMaxScroll) - ScaleEnd) / MajorTickVal)) + 0
+                    iEnd = CInt(xNumMajDivs + Fix((Math.Log10(.Properties.dMaxScroll) - ScaleEnd) / MajorTickVal))
 
                     For i = iStart To iEnd
                         TickVal = 10 ^ (ScaleBeg + MajorTickVal * i)
