@@ -529,9 +529,9 @@ Partial Public Class XYChartNETCtl
                         ' GetCount is read at the moment Dock is set, so the length reflects the
                         ' buttons visible at that time. SetToolbarLocation can later overwrite all
                         ' four values.
-                        mvarWidth = mvarButtons.GetCount * 24
+                        mvarWidth = mvarButtons.GetCount * TOOLBAR_BUTTON_WIDTH
                     Case PositionOptions.poLeft, PositionOptions.poRight
-                        mvarHeight = mvarButtons.GetCount * 24
+                        mvarHeight = mvarButtons.GetCount * TOOLBAR_BUTTON_HEIGHT
                 End Select
             End Set
         End Property
