@@ -58,12 +58,12 @@ Partial Public Class XYChartNETCtl
         Dim iYScaleEnd As Integer
         Dim YStart As Integer
         Dim YEnd As Integer
-        Dim YScaleTop As Integer
-        Dim YScaleHeight As Integer
+        Dim NumLabelLines As Integer
+        Dim YScaleWidth As Integer
         Dim CoordsTop As Integer
         Dim CoordsHeight As Integer
         Dim CoordsWidth As Integer
-        Dim VariableLeft As Integer
+        Dim YScaleLeft As Integer
 
         Try
             ' Cleared so an error before the first step is not logged under a stale step name from
@@ -351,25 +351,23 @@ Partial Public Class XYChartNETCtl
                             If m_YAxis(iYIndex).Scale.Visible Then
                                 ' calculate left position of crosshair values
                                 With YScaleNLabel(iYIndex)
-                                    VariableLeft = .Left ' Distance from left of form to start of left edge of y scale
-                                    ' YScaleHeight holds the width of the Y scale label area here,
-                                    ' not a height.
-                                    YScaleHeight = .Width 'Width of y scale
+                                    YScaleLeft = .Left ' Distance from left of form to start of left edge of y scale
+                                    YScaleWidth = .Width 'Width of y scale
                                 End With
 
                                 ' display y coordinate values
                                 With typYScale(iYIndex)
                                     ' calculate width of string
                                     YCrossHairHeight = 0
-                                    YScaleTop = 0
+                                    NumLabelLines = 0
 
                                     If .Properties.LabelVertical.LabelText <> "" Then
-                                        YScaleTop = 1
+                                        NumLabelLines = 1
                                         If InStr(.Properties.LabelVertical.LabelText, vbCrLf) > 0 Then
-                                            YScaleTop = 2
+                                            NumLabelLines = 2
 
                                         End If
-                                        YCrossHairHeight = (.Properties.LabelVertical.LabelFont.Height * YScaleTop) - 1
+                                        YCrossHairHeight = (.Properties.LabelVertical.LabelFont.Height * NumLabelLines) - 1
                                         ' 541 calculate the label height to arrive at the scale height
                                     End If
 
@@ -383,21 +381,21 @@ Partial Public Class XYChartNETCtl
                                     ' Its width is cut by 3 px. Right-aligned, it then ends 3 px
                                     ' inside the area's right edge; otherwise it ends 2 px past
                                     ' that edge.
-                                    If YCrossHairWidth > YScaleHeight - 6 Then
+                                    If YCrossHairWidth > YScaleWidth - 6 Then
                                         ' 541 too long then shift to inside of graph area
                                         YCrossHairWidth = CInt(gScaleGraphics.MeasureString(YScale(iYIndex), typYScale(iYIndex).Properties.ScaleFont).Width) - 3
 
                                         If .Properties.bAlignRightTop Then
-                                            YCrossHairLeft = (VariableLeft - YCrossHairWidth + YScaleHeight - 6) + 3
+                                            YCrossHairLeft = (YScaleLeft - YCrossHairWidth + YScaleWidth - 6) + 3
                                         Else
-                                            YCrossHairLeft = VariableLeft + 2 - YCrossHairWidth + YScaleHeight
+                                            YCrossHairLeft = YScaleLeft + 2 - YCrossHairWidth + YScaleWidth
                                         End If
                                     Else
                                         If .Properties.bAlignRightTop Then
                                             ' 541 align on outside of plot area
-                                            YCrossHairLeft = (VariableLeft + YScaleHeight) - (YCrossHairWidth + 6 + 1)
+                                            YCrossHairLeft = (YScaleLeft + YScaleWidth) - (YCrossHairWidth + 6 + 1)
                                         Else
-                                            YCrossHairLeft = (VariableLeft + 6) + 2
+                                            YCrossHairLeft = (YScaleLeft + 6) + 2
                                         End If
 
                                     End If
