@@ -478,8 +478,8 @@ Partial Public Class XYChartNETCtl
     Private Sub GenerateXLinearScale(ByVal iScale As Integer)
         Dim bAutoNumTic As Boolean
         Dim bInvert As Boolean
-        Dim dUnitsPerPix As Double
-        Dim dPixelsPerUnit As Double
+        Dim dPixelsPerStep As Double
+        Dim dFirstTickOffset As Double
         Dim dUnitLeft As Double
         Dim ScaleUnit As Double
         Dim ScaleBeg As Double
@@ -490,7 +490,7 @@ Partial Public Class XYChartNETCtl
         Dim xLabelLeft As Integer
         Dim MaxTTWidth As Integer
         Dim NumDecimals As Integer
-        Dim Temp As Integer
+        Dim SampleDecimals As Integer
         Dim xStringWidth As Integer
         Dim xNumMajDivs As Integer
         Dim i As Integer
@@ -533,19 +533,19 @@ Partial Public Class XYChartNETCtl
                 Else
                     gstrErrLastAction = "Num major ticks - Number"
                     ' Decimals come from the rounded log10 of a tenth of the range. Example: range
-                    ' 1 gives -1, so Temp is 2; range 20 gives 0, so Temp is 1; range 50 gives 1,
-                    ' so Temp is 0. A zero or negative range gives a non-finite log that CInt
-                    ' rejects, ending in the Catch.
+                    ' 1 gives -1, so SampleDecimals is 2; range 20 gives 0, so SampleDecimals is 1;
+                    ' range 50 gives 1, so SampleDecimals is 0. A zero or negative range gives a
+                    ' non-finite log that CInt rejects, ending in the Catch.
                     NumDecimals = CInt(System.Math.Log10((.Properties.dMax - .Properties.dMin) / 10.0#))
                     If NumDecimals > 0 Then
-                        Temp = 0
+                        SampleDecimals = 0
                     Else
-                        Temp = 1 - NumDecimals
+                        SampleDecimals = 1 - NumDecimals
                     End If
 
                     gstrErrLastAction = "Num major ticks - Format Number"
                     If .Properties.tNumericFormat = cNUMERICAUTOFORMAT Then
-                        xDummyVal = FormatNumber(.Properties.dMax, Temp, TriState.True, TriState.False, TriState.True)
+                        xDummyVal = FormatNumber(.Properties.dMax, SampleDecimals, TriState.True, TriState.False, TriState.True)
                     Else
                         xDummyVal = Format(.Properties.dMax, .Properties.tNumericFormat)
                     End If
@@ -584,7 +584,7 @@ Partial Public Class XYChartNETCtl
 
                 'Number of pixels per unit is the total length of the
                 'axis, divided by the total axis units
-                dUnitsPerPix = MaxTTWidth * typXScale(iScale).Results.dScale / (typXScale(iScale).Results.dAbsMax - typXScale(iScale).Results.dAbsMin)
+                dPixelsPerStep = MaxTTWidth * typXScale(iScale).Results.dScale / (typXScale(iScale).Results.dAbsMax - typXScale(iScale).Results.dAbsMin)
 
                 'Find pixel in the X direction of minumum X unit
                 dUnitLeft = typXScale(iScale).Results.dMin - typXScale(iScale).Results.dAbsMin
@@ -638,20 +638,20 @@ Partial Public Class XYChartNETCtl
 
                 ' determine the left side of the scale line starts at pixel position dUnitLeft when looking from left to right
                 ' by subtracting half of the scale offset. It is re-increased by this same amount when the MinPosPixels is calculated.
-                dPixelsPerUnit = .Properties.xScaleOffset + dUnitLeft / ScaleUnit * dUnitsPerPix
+                dFirstTickOffset = .Properties.xScaleOffset + dUnitLeft / ScaleUnit * dPixelsPerStep
 
                 'Set the scaling factor
-                typXScale(iScale).Results.dScalePixels = dUnitsPerPix
+                typXScale(iScale).Results.dScalePixels = dPixelsPerStep
 
                 'Update min and max properties
                 If bInvert Then
                     ' 541 origin of scale to the left
-                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dPixelsPerUnit
+                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dFirstTickOffset
                     ' Inverted scales are laid out from the label area's right edge leftwards.
                     typXScale(iScale).Results.dMinPosPixels = typXScale(iScale).Results.dMaxPosPixels - typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 Else
                     ' 541 origin of scale to the right
-                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dPixelsPerUnit
+                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dFirstTickOffset
                     typXScale(iScale).Results.dMaxPosPixels = typXScale(iScale).Results.dMinPosPixels + typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 End If
 
@@ -672,8 +672,8 @@ Partial Public Class XYChartNETCtl
     '     and sets the pixel positions of the scale.</remarks>
     Private Sub GenerateXLogScale(ByVal iScale As Integer)
         Dim bInvert As Boolean
-        Dim dUnitsPerPix As Double
-        Dim dPixelsPerUnit As Double
+        Dim dPixelsPerStep As Double
+        Dim dFirstTickOffset As Double
         Dim dUnitLeft As Double
         Dim xLineWidth As Integer
         Dim xLeft As Integer
@@ -696,7 +696,7 @@ Partial Public Class XYChartNETCtl
         Dim xPixels As Integer
         Dim StrLen1 As Integer
         Dim StrLen2 As Integer
-        Dim Max As Double
+        Dim SampleWidth As Double
         Dim iStart As Integer
         Dim iEnd As Integer
 
@@ -735,10 +735,10 @@ Partial Public Class XYChartNETCtl
                     ltxStr = ltxMin
                 End If
 
-                ' Max holds a whole-pixel width despite being a Double.
-                Max = CInt(gScaleGraphics.MeasureString(ltxStr, .Properties.ScaleFont).Width)
+                ' SampleWidth holds a whole-pixel width despite being a Double.
+                SampleWidth = CInt(gScaleGraphics.MeasureString(ltxStr, .Properties.ScaleFont).Width)
 
-                xNumMajDivs = CInt(MaxTTWidth / (.Properties.dTickLabelSpacing * Max + Max) - 1)
+                xNumMajDivs = CInt(MaxTTWidth / (.Properties.dTickLabelSpacing * SampleWidth + SampleWidth) - 1)
                 If xNumMajDivs < 2 Then xNumMajDivs = 2
 
                 'Calculate scaling factor
@@ -751,7 +751,7 @@ Partial Public Class XYChartNETCtl
 
                 ' Pixels per major step, in log10 units. Example: 460 px, dLogScale 1, log range 0
                 ' to 4 gives 115.
-                dUnitsPerPix = MaxTTWidth * typXScale(iScale).Results.dLogScale / (typXScale(iScale).Results.dLogAbsMax - typXScale(iScale).Results.dLogAbsMin)
+                dPixelsPerStep = MaxTTWidth * typXScale(iScale).Results.dLogScale / (typXScale(iScale).Results.dLogAbsMax - typXScale(iScale).Results.dLogAbsMin)
 
                 'Find pixel in the X direction of minumum X unit
                 ' 541.1a
@@ -789,7 +789,7 @@ Partial Public Class XYChartNETCtl
                         ' With few majors and over 65 px per step, a minor value is also measured.
                         ' Example: ScaleBeg 0, step 1, i 2, dScale 2 gives 100 + 200 = 300. If it
                         ' falls outside the scroll window, the previous text is measured again.
-                        If xNumMajDivs < 3 And dUnitsPerPix > 65 Then
+                        If xNumMajDivs < 3 And dPixelsPerStep > 65 Then
                             MinorTickVal1 = (10 ^ (ScaleBeg + i * MajorTickVal))
                             MinorTickVal2 = (ScaleUnit * 10 ^ (i * MajorTickVal))
                             ' Floors the minor increment at 1e-13.
@@ -825,19 +825,19 @@ Partial Public Class XYChartNETCtl
 
                 ' determine the left side of the scale line starts at pixel position dUnitLeft when looking from left to right
                 ' by subtracting half of the scale offset. It is re-increased by this same amount when the MinPosPixels is calculated.
-                dPixelsPerUnit = .Properties.xScaleOffset + dUnitLeft / MajorTickVal * dUnitsPerPix
+                dFirstTickOffset = .Properties.xScaleOffset + dUnitLeft / MajorTickVal * dPixelsPerStep
 
                 'Set the scaling factor
-                typXScale(iScale).Results.dScalePixels = dUnitsPerPix
+                typXScale(iScale).Results.dScalePixels = dPixelsPerStep
 
                 'Update min and max properties
                 If bInvert Then
                     ' 541 origin of scale to the left
-                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dPixelsPerUnit
+                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dFirstTickOffset
                     typXScale(iScale).Results.dMinPosPixels = typXScale(iScale).Results.dMaxPosPixels - typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 Else
                     ' 541 origin of scale to the right
-                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dPixelsPerUnit
+                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dFirstTickOffset
                     typXScale(iScale).Results.dMaxPosPixels = typXScale(iScale).Results.dMinPosPixels + typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 End If
             End With
