@@ -66,18 +66,18 @@ Partial Public Class XYChartNETCtl
         Dim dblDataWindow As Double
         Dim dblPercentLeft As Double
         Dim intX As Integer
-        Dim intNumScales As Integer
+        Dim intLastScale As Integer
 
         Try
             ' Changes made while SetScrollProps positions the bar are ignored here.
             If bManualSetScrollValue = False Then
                 gstrErrLastAction = ""
-                intNumScales = (m_NumXScales - 1)
+                intLastScale = (m_NumXScales - 1)
                 'Calculate new max/min values
                 gstrErrLastAction = "Get current min/max"
                 ' Starts from the windows the scales currently show. The log bounds give the
                 ' window width on log scales.
-                For intX = 0 To intNumScales
+                For intX = 0 To intLastScale
                     MinX(intX) = typXScale(intX).Results.dAbsMin
                     MaxX(intX) = typXScale(intX).Results.dAbsMax
                     MinLogX(intX) = typXScale(intX).Results.dLogAbsMin
@@ -89,7 +89,7 @@ Partial Public Class XYChartNETCtl
                     ' At either end the window is pinned exactly to that end of every scale rather
                     ' than computed from Value, whatever the rounding of Value.
                     If .Value = 0 Then
-                        For intX = 0 To intNumScales
+                        For intX = 0 To intLastScale
                             gstrErrLastAction = "(At min) Set min and max X for index " & CStr(intX)
                             If XLogScale(intX) = True Then
                                 dblDataWindow = (MaxLogX(intX) - MinLogX(intX))
@@ -112,7 +112,7 @@ Partial Public Class XYChartNETCtl
                             End If
                         Next intX
                     ElseIf .Value >= .Maximum - .LargeChange + 1 Then
-                        For intX = 0 To intNumScales
+                        For intX = 0 To intLastScale
                             gstrErrLastAction = "(At max) Set min and max X for index " & CStr(intX)
                             If XLogScale(intX) = True Then
                                 dblDataWindow = (MaxLogX(intX) - MinLogX(intX))
@@ -195,7 +195,7 @@ Partial Public Class XYChartNETCtl
                             End If
                         End If
                         ' Scale 0 is already set above, so this loop starts at 1.
-                        For intX = 1 To intNumScales
+                        For intX = 1 To intLastScale
                             gstrErrLastAction = "Set min and max X for index " & CStr(intX)
                             ' The skip needs both bounds to equal 0.1 exactly, and that scale
                             ' keeps the MinX/MaxX read above.
@@ -244,7 +244,7 @@ Partial Public Class XYChartNETCtl
                 gstrErrLastAction = "Update min/max"
 
                 'Regenerate scale with new min/max values
-                For intX = 0 To intNumScales
+                For intX = 0 To intLastScale
                     typXScale(intX).Properties.dMin = MinX(intX)
                     typXScale(intX).Properties.dMax = MaxX(intX)
                     ' bFreezeScale stays True through the redraw and is cleared only after
@@ -259,7 +259,7 @@ Partial Public Class XYChartNETCtl
                 End If
                 RedrawGridsNPlot(RedrawGridNPlotOptions.optHScroll)
 
-                For intX = 0 To intNumScales
+                For intX = 0 To intLastScale
                     typXScale(intX).Properties.bFreezeScale = False
                 Next intX
                 ' Raised only after a completed update. An exception skips it.
