@@ -107,7 +107,7 @@ Partial Public Class XYChartNETCtl
     ''' while either bar is.
     ''' </summary>
     Private Sub SetScrollProps()
-        Dim intX, intYStack As Integer
+        Dim intX, intYScale As Integer
         Try
             gstrErrLastAction = "Get current min/max"
             ' Read back from the generated scale, which decides the window actually shown.
@@ -122,13 +122,13 @@ Partial Public Class XYChartNETCtl
             ' Without stacking only the first vertical scroll bar is used.
             For intX = 0 To If(m_YStacking, m_NumYStacks - 1, 0)
                 gstrErrLastAction = "Set VS scroll properties for graph " & CStr(intX)
-                intYStack = If(m_YStacking, ArrYStackYScaleStart(intX), 0)
-                MinY(intYStack) = typYScale(intYStack).Results.dAbsMin
-                MaxY(intYStack) = typYScale(intYStack).Results.dAbsMax
+                intYScale = If(m_YStacking, ArrYStackYScaleStart(intX), 0)
+                MinY(intYScale) = typYScale(intYScale).Results.dAbsMin
+                MaxY(intYScale) = typYScale(intYScale).Results.dAbsMax
                 ' A vertical bar's value grows downward, so without inversion the offset is
                 ' measured from AbsMaxY at the top of the axis, the reverse of the horizontal bar.
-                SetScrollbarRange(VScrollArray(intX), MinY(intYStack), MaxY(intYStack), AbsMinY(intYStack), AbsMaxY(intYStack), _
-                                  typYScale(intYStack).Results.dScale, YLogScale(intYStack), Not YInvertScale(intYStack))
+                SetScrollbarRange(VScrollArray(intX), MinY(intYScale), MaxY(intYScale), AbsMinY(intYScale), AbsMaxY(intYScale), _
+                                  typYScale(intYScale).Results.dScale, YLogScale(intYScale), Not YInvertScale(intYScale))
             Next intX
             bManualSetScrollValue = False
 
