@@ -58,12 +58,12 @@ Partial Public Class XYChartNETCtl
         Dim iYScaleEnd As Integer
         Dim YStart As Integer
         Dim YEnd As Integer
-        Dim YScaleTop As Integer
-        Dim YScaleHeight As Integer
+        Dim NumLabelLines As Integer
+        Dim YScaleWidth As Integer
         Dim CoordsTop As Integer
         Dim CoordsHeight As Integer
         Dim CoordsWidth As Integer
-        Dim VariableLeft As Integer
+        Dim YScaleLeft As Integer
 
         Try
             ' Cleared so an error before the first step is not logged under a stale step name from
@@ -71,8 +71,8 @@ Partial Public Class XYChartNETCtl
             gstrErrLastAction = ""
 
             ' With zero scales the last index is -1 and the loops below run zero times.
-            xScaleLastIndex = CInt(m_NumXScales - 1)
-            yScaleLastIndex = CInt(m_NumYScales - 1)
+            xScaleLastIndex = m_NumXScales - 1
+            yScaleLastIndex = m_NumYScales - 1
 
             ReDim XScale(xScaleLastIndex)
             ReDim YScale(yScaleLastIndex)
@@ -124,7 +124,7 @@ Partial Public Class XYChartNETCtl
 
                         End If
                         ' determine the number of significant decimals
-                        NumDecimalsX(iXIndex) = CalcNumDec((XValForProfile(iXIndex)), typXScale(iXIndex))
+                        NumDecimalsX(iXIndex) = CalcNumDec(XValForProfile(iXIndex), typXScale(iXIndex))
 
                     End If
 
@@ -256,8 +256,8 @@ Partial Public Class XYChartNETCtl
                         For k = FirstYStackIndex To LastYStackIndex
 
                             If m_YStack(k).Visible Then
-                                YStart = CInt(GraphPicture(k).Top + gPlotBorderThickness)
-                                YEnd = CInt(YStart + gScaleHeight(k))
+                                YStart = GraphPicture(k).Top + gPlotBorderThickness
+                                YEnd = YStart + gScaleHeight(k)
 
                                 ' One segment per visible stacked graph, from its top plus the
                                 ' border down gScaleHeight(k). Hidden graphs and the gaps between
@@ -268,7 +268,7 @@ Partial Public Class XYChartNETCtl
                         Next k
                     Else
                         ' only 1 graph involved
-                        mGraphics.DrawLine(gMyPen, CInt(x), CInt(gScaleTop(0)), CInt(x), CInt(gScaleTop(0) + gScaleHeight(0)))
+                        mGraphics.DrawLine(gMyPen, CInt(x), gScaleTop(0), CInt(x), gScaleTop(0) + gScaleHeight(0))
 
                     End If
                     If .CoordsVisible Then
@@ -287,7 +287,7 @@ Partial Public Class XYChartNETCtl
                                     CoordsWidth = CInt(gScaleGraphics.MeasureString(XScale(iXIndex), typXScale(iXIndex).Properties.ScaleFont).Width)
 
                                     ' Centres the label horizontally on the vertical crosshair.
-                                    XCrossHairLeft = (CInt(CDbl(x) - CDbl(CoordsWidth) / 2.0#))
+                                    XCrossHairLeft = CInt(x - CoordsWidth / 2.0#)
                                     If .Properties.bAlignRightTop Then
                                         ' Top-aligned labels sit 8 px below the label area's top.
                                         ' The others sit 6 px above its bottom edge.
@@ -296,7 +296,7 @@ Partial Public Class XYChartNETCtl
                                         XCrossHairTop = (CoordsTop + CoordsHeight) - (6 + typXScale(iXIndex).Properties.ScaleFont.Height)
                                     End If
 
-                                    XCrossHairHeight = CInt(typXScale(iXIndex).Properties.ScaleFont.Height)
+                                    XCrossHairHeight = typXScale(iXIndex).Properties.ScaleFont.Height
                                     XCrossHairWidth = CoordsWidth
 
                                     ' display backcolor
@@ -326,7 +326,7 @@ Partial Public Class XYChartNETCtl
 
                     ' The horizontal line always spans the full scale width, whatever the
                     ' stacking.
-                    mGraphics.DrawLine(gMyPen, CInt(gScaleLeft), CInt(y), CInt(gScaleLeft + gScaleWidth), CInt(y))
+                    mGraphics.DrawLine(gMyPen, gScaleLeft, CInt(y), gScaleLeft + gScaleWidth, CInt(y))
 
                     If .CoordsVisible Then
 
@@ -351,31 +351,29 @@ Partial Public Class XYChartNETCtl
                             If m_YAxis(iYIndex).Scale.Visible Then
                                 ' calculate left position of crosshair values
                                 With YScaleNLabel(iYIndex)
-                                    VariableLeft = .Left ' Distance from left of form to start of left edge of y scale
-                                    ' YScaleHeight holds the width of the Y scale label area here,
-                                    ' not a height.
-                                    YScaleHeight = .Width 'Width of y scale
+                                    YScaleLeft = .Left ' Distance from left of form to start of left edge of y scale
+                                    YScaleWidth = .Width 'Width of y scale
                                 End With
 
                                 ' display y coordinate values
                                 With typYScale(iYIndex)
                                     ' calculate width of string
                                     YCrossHairHeight = 0
-                                    YScaleTop = 0
+                                    NumLabelLines = 0
 
                                     If .Properties.LabelVertical.LabelText <> "" Then
-                                        YScaleTop = 1
+                                        NumLabelLines = 1
                                         If InStr(.Properties.LabelVertical.LabelText, vbCrLf) > 0 Then
-                                            YScaleTop = 2
+                                            NumLabelLines = 2
 
                                         End If
-                                        YCrossHairHeight = (.Properties.LabelVertical.LabelFont.Height * YScaleTop) - 1
+                                        YCrossHairHeight = (.Properties.LabelVertical.LabelFont.Height * NumLabelLines) - 1
                                         ' 541 calculate the label height to arrive at the scale height
                                     End If
 
-                                    YCrossHairHeight = CInt(typYScale(iYIndex).Properties.ScaleFont.Height)
+                                    YCrossHairHeight = typYScale(iYIndex).Properties.ScaleFont.Height
                                     ' Centres the label vertically on the horizontal crosshair.
-                                    YCrossHairTop = CInt(CDbl(y) - CDbl(YCrossHairHeight) / 2.0#)
+                                    YCrossHairTop = CInt(y - YCrossHairHeight / 2.0#)
 
                                     YCrossHairWidth = CInt(gScaleGraphics.MeasureString(YScale(iYIndex), typYScale(iYIndex).Properties.ScaleFont).Width)
 
@@ -383,21 +381,21 @@ Partial Public Class XYChartNETCtl
                                     ' Its width is cut by 3 px. Right-aligned, it then ends 3 px
                                     ' inside the area's right edge; otherwise it ends 2 px past
                                     ' that edge.
-                                    If YCrossHairWidth > YScaleHeight - 6 Then
+                                    If YCrossHairWidth > YScaleWidth - 6 Then
                                         ' 541 too long then shift to inside of graph area
                                         YCrossHairWidth = CInt(gScaleGraphics.MeasureString(YScale(iYIndex), typYScale(iYIndex).Properties.ScaleFont).Width) - 3
 
                                         If .Properties.bAlignRightTop Then
-                                            YCrossHairLeft = (VariableLeft - YCrossHairWidth + YScaleHeight - 6) + 3
+                                            YCrossHairLeft = (YScaleLeft - YCrossHairWidth + YScaleWidth - 6) + 3
                                         Else
-                                            YCrossHairLeft = VariableLeft + 2 - YCrossHairWidth + YScaleHeight
+                                            YCrossHairLeft = YScaleLeft + 2 - YCrossHairWidth + YScaleWidth
                                         End If
                                     Else
                                         If .Properties.bAlignRightTop Then
                                             ' 541 align on outside of plot area
-                                            YCrossHairLeft = (VariableLeft + YScaleHeight) - (YCrossHairWidth + 6 + 1)
+                                            YCrossHairLeft = (YScaleLeft + YScaleWidth) - (YCrossHairWidth + 6 + 1)
                                         Else
-                                            YCrossHairLeft = (VariableLeft + 6) + 2
+                                            YCrossHairLeft = (YScaleLeft + 6) + 2
                                         End If
 
                                     End If
@@ -480,8 +478,8 @@ Partial Public Class XYChartNETCtl
     Private Sub GenerateXLinearScale(ByVal iScale As Integer)
         Dim bAutoNumTic As Boolean
         Dim bInvert As Boolean
-        Dim dUnitsPerPix As Double
-        Dim dPixelsPerUnit As Double
+        Dim dPixelsPerStep As Double
+        Dim dFirstTickOffset As Double
         Dim dUnitLeft As Double
         Dim ScaleUnit As Double
         Dim ScaleBeg As Double
@@ -492,7 +490,7 @@ Partial Public Class XYChartNETCtl
         Dim xLabelLeft As Integer
         Dim MaxTTWidth As Integer
         Dim NumDecimals As Integer
-        Dim Temp As Integer
+        Dim SampleDecimals As Integer
         Dim xStringWidth As Integer
         Dim xNumMajDivs As Integer
         Dim i As Integer
@@ -535,19 +533,19 @@ Partial Public Class XYChartNETCtl
                 Else
                     gstrErrLastAction = "Num major ticks - Number"
                     ' Decimals come from the rounded log10 of a tenth of the range. Example: range
-                    ' 1 gives -1, so Temp is 2; range 20 gives 0, so Temp is 1; range 50 gives 1,
-                    ' so Temp is 0. A zero or negative range gives a non-finite log that CInt
-                    ' rejects, ending in the Catch.
+                    ' 1 gives -1, so SampleDecimals is 2; range 20 gives 0, so SampleDecimals is 1;
+                    ' range 50 gives 1, so SampleDecimals is 0. A zero or negative range gives a
+                    ' non-finite log that CInt rejects, ending in the Catch.
                     NumDecimals = CInt(System.Math.Log10((.Properties.dMax - .Properties.dMin) / 10.0#))
                     If NumDecimals > 0 Then
-                        Temp = 0
+                        SampleDecimals = 0
                     Else
-                        Temp = 1 - NumDecimals
+                        SampleDecimals = 1 - NumDecimals
                     End If
 
                     gstrErrLastAction = "Num major ticks - Format Number"
                     If .Properties.tNumericFormat = cNUMERICAUTOFORMAT Then
-                        xDummyVal = FormatNumber(.Properties.dMax, Temp, TriState.True, TriState.False, TriState.True)
+                        xDummyVal = FormatNumber(.Properties.dMax, SampleDecimals, TriState.True, TriState.False, TriState.True)
                     Else
                         xDummyVal = Format(.Properties.dMax, .Properties.tNumericFormat)
                     End If
@@ -586,7 +584,7 @@ Partial Public Class XYChartNETCtl
 
                 'Number of pixels per unit is the total length of the
                 'axis, divided by the total axis units
-                dUnitsPerPix = MaxTTWidth * typXScale(iScale).Results.dScale / (typXScale(iScale).Results.dAbsMax - typXScale(iScale).Results.dAbsMin)
+                dPixelsPerStep = MaxTTWidth * typXScale(iScale).Results.dScale / (typXScale(iScale).Results.dAbsMax - typXScale(iScale).Results.dAbsMin)
 
                 'Find pixel in the X direction of minumum X unit
                 dUnitLeft = typXScale(iScale).Results.dMin - typXScale(iScale).Results.dAbsMin
@@ -640,20 +638,20 @@ Partial Public Class XYChartNETCtl
 
                 ' determine the left side of the scale line starts at pixel position dUnitLeft when looking from left to right
                 ' by subtracting half of the scale offset. It is re-increased by this same amount when the MinPosPixels is calculated.
-                dPixelsPerUnit = .Properties.xScaleOffset + dUnitLeft / ScaleUnit * dUnitsPerPix
+                dFirstTickOffset = .Properties.xScaleOffset + dUnitLeft / ScaleUnit * dPixelsPerStep
 
                 'Set the scaling factor
-                typXScale(iScale).Results.dScalePixels = dUnitsPerPix
+                typXScale(iScale).Results.dScalePixels = dPixelsPerStep
 
                 'Update min and max properties
                 If bInvert Then
                     ' 541 origin of scale to the left
-                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dPixelsPerUnit
+                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dFirstTickOffset
                     ' Inverted scales are laid out from the label area's right edge leftwards.
                     typXScale(iScale).Results.dMinPosPixels = typXScale(iScale).Results.dMaxPosPixels - typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 Else
                     ' 541 origin of scale to the right
-                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dPixelsPerUnit
+                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dFirstTickOffset
                     typXScale(iScale).Results.dMaxPosPixels = typXScale(iScale).Results.dMinPosPixels + typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 End If
 
@@ -674,8 +672,8 @@ Partial Public Class XYChartNETCtl
     '     and sets the pixel positions of the scale.</remarks>
     Private Sub GenerateXLogScale(ByVal iScale As Integer)
         Dim bInvert As Boolean
-        Dim dUnitsPerPix As Double
-        Dim dPixelsPerUnit As Double
+        Dim dPixelsPerStep As Double
+        Dim dFirstTickOffset As Double
         Dim dUnitLeft As Double
         Dim xLineWidth As Integer
         Dim xLeft As Integer
@@ -698,7 +696,7 @@ Partial Public Class XYChartNETCtl
         Dim xPixels As Integer
         Dim StrLen1 As Integer
         Dim StrLen2 As Integer
-        Dim Max As Double
+        Dim SampleWidth As Double
         Dim iStart As Integer
         Dim iEnd As Integer
 
@@ -737,10 +735,10 @@ Partial Public Class XYChartNETCtl
                     ltxStr = ltxMin
                 End If
 
-                ' Max holds a whole-pixel width despite being a Double.
-                Max = CInt(gScaleGraphics.MeasureString(ltxStr, .Properties.ScaleFont).Width)
+                ' SampleWidth holds a whole-pixel width despite being a Double.
+                SampleWidth = CInt(gScaleGraphics.MeasureString(ltxStr, .Properties.ScaleFont).Width)
 
-                xNumMajDivs = CInt(MaxTTWidth / (.Properties.dTickLabelSpacing * Max + Max) - 1)
+                xNumMajDivs = CInt(MaxTTWidth / (.Properties.dTickLabelSpacing * SampleWidth + SampleWidth) - 1)
                 If xNumMajDivs < 2 Then xNumMajDivs = 2
 
                 'Calculate scaling factor
@@ -753,7 +751,7 @@ Partial Public Class XYChartNETCtl
 
                 ' Pixels per major step, in log10 units. Example: 460 px, dLogScale 1, log range 0
                 ' to 4 gives 115.
-                dUnitsPerPix = MaxTTWidth * typXScale(iScale).Results.dLogScale / (typXScale(iScale).Results.dLogAbsMax - typXScale(iScale).Results.dLogAbsMin)
+                dPixelsPerStep = MaxTTWidth * typXScale(iScale).Results.dLogScale / (typXScale(iScale).Results.dLogAbsMax - typXScale(iScale).Results.dLogAbsMin)
 
                 'Find pixel in the X direction of minumum X unit
                 ' 541.1a
@@ -776,7 +774,7 @@ Partial Public Class XYChartNETCtl
                     ' ScaleEnd 4, 4 divisions gives iEnd 4 + Fix(-1) = 3. A non-positive scroll
                     ' bound makes Log10 non-finite and CInt throws.
                     iStart = CInt(-1.0# + (Math.Log10(.Properties.dMinScroll) - ScaleBeg) / MajorTickVal)
-                    iEnd = CInt(xNumMajDivs + Fix((Math.Log10(.Properties.dMaxScroll) - ScaleEnd) / MajorTickVal)) + 0
+                    iEnd = CInt(xNumMajDivs + Fix((Math.Log10(.Properties.dMaxScroll) - ScaleEnd) / MajorTickVal))
 
                     For i = iStart To iEnd
                         TickVal = 10 ^ (ScaleBeg + MajorTickVal * i)
@@ -791,7 +789,7 @@ Partial Public Class XYChartNETCtl
                         ' With few majors and over 65 px per step, a minor value is also measured.
                         ' Example: ScaleBeg 0, step 1, i 2, dScale 2 gives 100 + 200 = 300. If it
                         ' falls outside the scroll window, the previous text is measured again.
-                        If xNumMajDivs < 3 And dUnitsPerPix > 65 Then
+                        If xNumMajDivs < 3 And dPixelsPerStep > 65 Then
                             MinorTickVal1 = (10 ^ (ScaleBeg + i * MajorTickVal))
                             MinorTickVal2 = (ScaleUnit * 10 ^ (i * MajorTickVal))
                             ' Floors the minor increment at 1e-13.
@@ -827,19 +825,19 @@ Partial Public Class XYChartNETCtl
 
                 ' determine the left side of the scale line starts at pixel position dUnitLeft when looking from left to right
                 ' by subtracting half of the scale offset. It is re-increased by this same amount when the MinPosPixels is calculated.
-                dPixelsPerUnit = .Properties.xScaleOffset + dUnitLeft / MajorTickVal * dUnitsPerPix
+                dFirstTickOffset = .Properties.xScaleOffset + dUnitLeft / MajorTickVal * dPixelsPerStep
 
                 'Set the scaling factor
-                typXScale(iScale).Results.dScalePixels = dUnitsPerPix
+                typXScale(iScale).Results.dScalePixels = dPixelsPerStep
 
                 'Update min and max properties
                 If bInvert Then
                     ' 541 origin of scale to the left
-                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dPixelsPerUnit
+                    typXScale(iScale).Results.dMaxPosPixels = xLabelLeft + xLabelWidth - dFirstTickOffset
                     typXScale(iScale).Results.dMinPosPixels = typXScale(iScale).Results.dMaxPosPixels - typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 Else
                     ' 541 origin of scale to the right
-                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dPixelsPerUnit
+                    typXScale(iScale).Results.dMinPosPixels = xLabelLeft + dFirstTickOffset
                     typXScale(iScale).Results.dMaxPosPixels = typXScale(iScale).Results.dMinPosPixels + typXScale(iScale).Results.xNumMajorTicks * typXScale(iScale).Results.dScalePixels
                 End If
             End With
