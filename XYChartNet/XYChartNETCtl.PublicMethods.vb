@@ -455,11 +455,11 @@ Partial Public Class XYChartNETCtl
                         ' Limits are kept in scaled units, so they are rescaled by NewX / OldX.
                         ' Factor 1 to 1000 turns a minimum of 2 into 2000. Both factors are
                         ' divisors here and must be nonzero.
-                        MinX(XIndex) = CType(MinX(XIndex) / OldX * NewX, Double)
-                        MaxX(XIndex) = CType(MaxX(XIndex) / OldX * NewX, Double)
+                        MinX(XIndex) = MinX(XIndex) / OldX * NewX
+                        MaxX(XIndex) = MaxX(XIndex) / OldX * NewX
 
                         ' only want to update/change scale factor if crosshairs are visible
-                        If CrosshairsSelect And XIndex = 0 Then XCrossHairValue = CType(XCrossHairValue / OldX * NewX, Double)
+                        If CrosshairsSelect And XIndex = 0 Then XCrossHairValue = XCrossHairValue / OldX * NewX
                         ' Recording the applied factor keeps the next pass from rescaling the same
                         ' limits again.
                         .SetOldScaleFactor(.ScaleFactor)
@@ -541,11 +541,11 @@ Partial Public Class XYChartNETCtl
                         bNeedToRecalcAbsXY = True
                         ' Y limits are rescaled by NewY / OldY. Factor 1 to 0.5 turns a maximum of
                         ' 40 into 20.
-                        MinY(YIndex) = CType(MinY(YIndex) / OldY * NewY, Double)
-                        MaxY(YIndex) = CType(MaxY(YIndex) / OldY * NewY, Double)
+                        MinY(YIndex) = MinY(YIndex) / OldY * NewY
+                        MaxY(YIndex) = MaxY(YIndex) / OldY * NewY
 
                         ' only want to update/change scale factor if crosshairs are visible
-                        If CrosshairsSelect And YIndex = 0 Then YCrossHairValue = CType(YCrossHairValue / OldY * NewY, Double)
+                        If CrosshairsSelect And YIndex = 0 Then YCrossHairValue = YCrossHairValue / OldY * NewY
                         .SetOldScaleFactor(.ScaleFactor)
                     End If
 
@@ -657,11 +657,11 @@ Partial Public Class XYChartNETCtl
                     NewX = .ScaleFactor
                     If OldX <> NewX Then
                         bNeedToRecalcAbsXY = True
-                        MinX(XIndex) = CType(MinX(XIndex) / OldX * NewX, Double)
-                        MaxX(XIndex) = CType(MaxX(XIndex) / OldX * NewX, Double)
+                        MinX(XIndex) = MinX(XIndex) / OldX * NewX
+                        MaxX(XIndex) = MaxX(XIndex) / OldX * NewX
 
                         ' only want to update/change scale factor if crosshairs are visible
-                        If CrosshairsSelect And XIndex = 0 Then XCrossHairValue = CType(XCrossHairValue / OldX * NewX, Double)
+                        If CrosshairsSelect And XIndex = 0 Then XCrossHairValue = XCrossHairValue / OldX * NewX
                         .SetOldScaleFactor(.ScaleFactor)
                     End If
 
@@ -714,11 +714,11 @@ Partial Public Class XYChartNETCtl
                     ' Y limits are rescaled by NewY / OldY, as in Refresh.
                     If OldY <> NewY Then
                         bNeedToRecalcAbsXY = True
-                        MinY(YIndex) = CType(MinY(YIndex) / OldY * NewY, Double)
-                        MaxY(YIndex) = CType(MaxY(YIndex) / OldY * NewY, Double)
+                        MinY(YIndex) = MinY(YIndex) / OldY * NewY
+                        MaxY(YIndex) = MaxY(YIndex) / OldY * NewY
 
                         ' only want to update/change scale factor if crosshairs are visible
-                        If CrosshairsSelect And YIndex = 0 Then YCrossHairValue = CType(YCrossHairValue / OldY * NewY, Double)
+                        If CrosshairsSelect And YIndex = 0 Then YCrossHairValue = YCrossHairValue / OldY * NewY
                         .SetOldScaleFactor(.ScaleFactor)
                     End If
 
