@@ -307,8 +307,7 @@ Partial Public Class XYChartNETCtl
     Public Function GetVersionMajor() As Integer
         Dim iMajor As Integer
 
-        ' Version.Major is already an Integer, so CInt does not change the value.
-        iMajor = CInt(Me.GetType().Assembly.GetName.Version.Major)
+        iMajor = Me.GetType().Assembly.GetName.Version.Major
 
         Return iMajor
 
@@ -317,7 +316,7 @@ Partial Public Class XYChartNETCtl
     Public Function GetVersionMinor() As Integer
         Dim iMinor As Integer
 
-        iMinor = CInt(Me.GetType().Assembly.GetName.Version.Minor)
+        iMinor = Me.GetType().Assembly.GetName.Version.Minor
 
         Return iMinor
 
