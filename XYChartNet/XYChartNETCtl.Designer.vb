@@ -305,20 +305,12 @@ Partial Public Class XYChartNETCtl
     End Function
 
     Public Function GetVersionMajor() As Integer
-        Dim iMajor As Integer
-
-        iMajor = Me.GetType().Assembly.GetName.Version.Major
-
-        Return iMajor
+        Return Me.GetType().Assembly.GetName.Version.Major
 
     End Function
 
     Public Function GetVersionMinor() As Integer
-        Dim iMinor As Integer
-
-        iMinor = Me.GetType().Assembly.GetName.Version.Minor
-
-        Return iMinor
+        Return Me.GetType().Assembly.GetName.Version.Minor
 
     End Function
 
