@@ -307,9 +307,9 @@ Partial Public Class XYChartNETCtl
                             ' plot, and each later one 6 pixels closer to the plot, so scale 0
                             ' ends up next to the plot. maxIdx holds the previously placed
                             ' scale and is read only after firstPass is cleared.
-                            XScaleNLabel(p).Top = CInt(gCCHeight - gChartBorderThickness - XScaleNLabel(p).Height - ControlsBelowGraph + xAdjBottom)
+                            XScaleNLabel(p).Top = gCCHeight - gChartBorderThickness - XScaleNLabel(p).Height - ControlsBelowGraph + xAdjBottom
                         Else
-                            XScaleNLabel(p).Top = CInt(XScaleNLabel(maxIdx).Top - XScaleNLabel(p).Height - 6)
+                            XScaleNLabel(p).Top = XScaleNLabel(maxIdx).Top - XScaleNLabel(p).Height - 6
                         End If
                         maxIdx = idx
                     Else
@@ -318,9 +318,9 @@ Partial Public Class XYChartNETCtl
                             firstPassRight = False
                             ' Same order above the plot: the highest visible index sits at the
                             ' top of the band, and later ones stack downward toward the plot.
-                            XScaleNLabel(p).Top = CInt(gChartBorderThickness + ControlsAboveGraph - xAdjTop)
+                            XScaleNLabel(p).Top = gChartBorderThickness + ControlsAboveGraph - xAdjTop
                         Else
-                            XScaleNLabel(p).Top = CInt(XScaleNLabel(rightIdx).Top + XScaleNLabel(rightIdx).Height + 6)
+                            XScaleNLabel(p).Top = XScaleNLabel(rightIdx).Top + XScaleNLabel(rightIdx).Height + 6
                         End If
                         rightIdx = idx
                     End If
@@ -405,7 +405,7 @@ Partial Public Class XYChartNETCtl
                             GraphPicture(stackIdx).Height = 0
                         Else
                             heightPercentage = m_YStack(idx).HeightPercentage
-                            If heightPercentage > 100 - cumulutiveHeightPercentage Then heightPercentage = CType(100 - cumulutiveHeightPercentage, Single)
+                            If heightPercentage > 100 - cumulutiveHeightPercentage Then heightPercentage = 100 - cumulutiveHeightPercentage
                             GraphPicture(stackIdx).Height = CType((heightPercentage * (gCCHeight - fullChartHeight)) / 100, Int32)
                             cumulutiveHeightPercentage = cumulutiveHeightPercentage + heightPercentage
                         End If
@@ -473,8 +473,8 @@ Partial Public Class XYChartNETCtl
             Else
                 For idx = 0 To numYMax
                     tmpYScales = CType(m_YAxis(idx).Grid.LineWidth, Int32)
-                    YScaleNLabel(idx).Top = CInt(gScaleTop(0) - typYScale(idx).Properties.xScaleOffset + (tmpYScales \ 2))
-                    YScaleNLabel(idx).Height = CInt(gScaleHeight(0) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - tmpYScales)
+                    YScaleNLabel(idx).Top = gScaleTop(0) - typYScale(idx).Properties.xScaleOffset + (tmpYScales \ 2)
+                    YScaleNLabel(idx).Height = gScaleHeight(0) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - tmpYScales
                 Next
             End If
             For idx = 0 To numYMax
@@ -673,11 +673,11 @@ Partial Public Class XYChartNETCtl
                                         ' outermost; each later one is placed 6 pixels to the
                                         ' right of the one before.
                                         YScaleNLabel(i).Left = _
-                                            CInt(gChartBorderThickness + xLeft - maxLeftLabelWidth(idx))
+                                            gChartBorderThickness + xLeft - maxLeftLabelWidth(idx)
                                     Else
                                         firstYscaleIdx = maxLeftIdx
-                                        YScaleNLabel(i).Left = CInt(YScaleNLabel(firstYscaleIdx).Left + _
-                                        YScaleNLabel(firstYscaleIdx).Width + 6)
+                                        YScaleNLabel(i).Left = YScaleNLabel(firstYscaleIdx).Left + _
+                                        YScaleNLabel(firstYscaleIdx).Width + 6
                                     End If
                                     maxLeftIdx = i
                                 Else
@@ -690,10 +690,10 @@ Partial Public Class XYChartNETCtl
                                         ' scrollbar. Each later, lower-index scale is placed 6
                                         ' pixels to its left.
                                         YScaleNLabel(lastYScaleIdx).Left = _
-                                            CInt(gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightLabelWidth(idx) - YScaleNLabel(lastYScaleIdx).Width)
+                                            gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightLabelWidth(idx) - YScaleNLabel(lastYScaleIdx).Width
                                     Else
-                                        YScaleNLabel(lastYScaleIdx).Left = CInt(YScaleNLabel(minRightIdx).Left - _
-                                        YScaleNLabel(lastYScaleIdx).Width - 6)
+                                        YScaleNLabel(lastYScaleIdx).Left = YScaleNLabel(minRightIdx).Left - _
+                                        YScaleNLabel(lastYScaleIdx).Width - 6
                                     End If
                                     minRightIdx = i
                                 End If
@@ -716,10 +716,10 @@ Partial Public Class XYChartNETCtl
                         If YScale.Position = ScalePositionOptions.spLeftOrBottom Then
                             If firstPass = True Then
                                 firstPass = False
-                                YScaleNLabel(idx).Left = CInt(gChartBorderThickness + xLeft - maxLeftWidth)
+                                YScaleNLabel(idx).Left = gChartBorderThickness + xLeft - maxLeftWidth
                             Else
                                 prevLeftIdx = maxLeftIdx
-                                YScaleNLabel(idx).Left = CInt(YScaleNLabel(prevLeftIdx).Left + YScaleNLabel(prevLeftIdx).Width + 6)
+                                YScaleNLabel(idx).Left = YScaleNLabel(prevLeftIdx).Left + YScaleNLabel(prevLeftIdx).Width + 6
                             End If
                             maxLeftIdx = idx
                         Else
@@ -727,9 +727,9 @@ Partial Public Class XYChartNETCtl
                             If firstPassRight = True Then
                                 firstPassRight = False
                                 YScaleNLabel(minRightIdx).Left = _
-                                    CInt(gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightWidth - YScaleNLabel(minRightIdx).Width)
+                                    gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightWidth - YScaleNLabel(minRightIdx).Width
                             Else
-                                YScaleNLabel(minRightIdx).Left = CInt(YScaleNLabel(maxRightIdx).Left - YScaleNLabel(minRightIdx).Width - 6)
+                                YScaleNLabel(minRightIdx).Left = YScaleNLabel(maxRightIdx).Left - YScaleNLabel(minRightIdx).Width - 6
                             End If
                             maxRightIdx = idx
                         End If
@@ -869,7 +869,7 @@ Partial Public Class XYChartNETCtl
                     ' The horizontal scrollbar sits under the last visible stack, and each
                     ' vertical scrollbar matches its stack's top and height at the plot's
                     ' right edge.
-                    .Top = CInt(GraphPicture(LastYStackIndex).Top + GraphPicture(LastYStackIndex).Height)
+                    .Top = GraphPicture(LastYStackIndex).Top + GraphPicture(LastYStackIndex).Height
                     .Left = startLeft
                     .Width = startWidth
                 End With
@@ -898,7 +898,7 @@ Partial Public Class XYChartNETCtl
                 Next
             Else
                 With HScroll1
-                    .Top = CInt(startTop + startHeight)
+                    .Top = startTop + startHeight
                     .Left = startLeft
                     .Width = startWidth
                 End With
