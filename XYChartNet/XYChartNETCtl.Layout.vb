@@ -216,8 +216,8 @@ Partial Public Class XYChartNETCtl
             ClearChartImage()
 
             ' Accommodate the x scales at the bottom and at the top
-            Dim tmpXScales As Int32 = 1 - 1
-            Dim tmpYScales As Int32 = 1 - 1
+            Dim xGridWidth As Int32 = 1 - 1
+            Dim yGridWidth As Int32 = 1 - 1
             Dim xAdjBottom As Int32 = 0
             Dim xAdjTop As Int32 = 0
             For idx = numXMax To 0 Step -1
@@ -456,7 +456,7 @@ Partial Public Class XYChartNETCtl
                     If ArrYStacks(i) = True Then
                         maxYScaleIdx = yScaleIndex + m_YStack(i).NumYScales - 1
                         For stackIndex = yScaleIndex To maxYScaleIdx
-                            tmpYScales = CType(m_YAxis(stackIndex).Grid.LineWidth, Int32)
+                            yGridWidth = CType(m_YAxis(stackIndex).Grid.LineWidth, Int32)
                             idx = stackIndex
                             ' The y scale control reaches xScaleOffset above the plot interior
                             ' and xScaleOffset minus xLabelOffset below it. It is shrunk by
@@ -464,17 +464,17 @@ Partial Public Class XYChartNETCtl
                             ' overhang the plot. For example, gScaleTop 50, gScaleHeight 300,
                             ' offsets 8 and 3 and a 2-pixel grid give Top 43 and Height 311.
                             YScaleNLabel(stackIndex).Top = _
-                                (gScaleTop(i) - typYScale(idx).Properties.xScaleOffset + (tmpYScales \ 2))
+                                (gScaleTop(i) - typYScale(idx).Properties.xScaleOffset + (yGridWidth \ 2))
                             YScaleNLabel(stackIndex).Height = _
-                                gScaleHeight(i) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - tmpYScales
+                                gScaleHeight(i) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - yGridWidth
                         Next
                     End If
                 Next
             Else
                 For idx = 0 To numYMax
-                    tmpYScales = CType(m_YAxis(idx).Grid.LineWidth, Int32)
-                    YScaleNLabel(idx).Top = gScaleTop(0) - typYScale(idx).Properties.xScaleOffset + (tmpYScales \ 2)
-                    YScaleNLabel(idx).Height = gScaleHeight(0) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - tmpYScales
+                    yGridWidth = CType(m_YAxis(idx).Grid.LineWidth, Int32)
+                    YScaleNLabel(idx).Top = gScaleTop(0) - typYScale(idx).Properties.xScaleOffset + (yGridWidth \ 2)
+                    YScaleNLabel(idx).Height = gScaleHeight(0) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - yGridWidth
                 Next
             End If
             For idx = 0 To numYMax
@@ -783,14 +783,14 @@ Partial Public Class XYChartNETCtl
             ' the plot.
             gstrErrLastAction = "Set X Scales width"
             For idx = numXMax To 0 Step -1
-                tmpXScales = CType(m_XAxis(idx).Grid.LineWidth, Int32)
+                xGridWidth = CType(m_XAxis(idx).Grid.LineWidth, Int32)
                 xScaleOffset = typXScale(idx).Properties.xScaleOffset
                 ' Same pattern as the y scales: the x scale extends xScaleOffset past each
                 ' side of the plot interior, less the grid line width. For example, a plot 400
                 ' wide at left 60 with no border, offset 10 and a 1-pixel grid gives Width 419
                 ' and Left 50.
-                XScaleNLabel(idx).Width = startWidth + xScaleOffset * 2 - (gPlotBorderThickness * 2) - tmpXScales
-                XScaleNLabel(idx).Left = startLeft + gPlotBorderThickness - xScaleOffset + (tmpXScales \ 2)
+                XScaleNLabel(idx).Width = startWidth + xScaleOffset * 2 - (gPlotBorderThickness * 2) - xGridWidth
+                XScaleNLabel(idx).Left = startLeft + gPlotBorderThickness - xScaleOffset + (xGridWidth \ 2)
             Next
             ' This function must be placed after the call to the function above, otherwise, the offsets
             ' are incorrect because they are called based on the size of XScaleNLabel.Width.
