@@ -216,8 +216,8 @@ Partial Public Class XYChartNETCtl
             ClearChartImage()
 
             ' Accommodate the x scales at the bottom and at the top
-            Dim xGridWidth As Int32 = 1 - 1
-            Dim yGridWidth As Int32 = 1 - 1
+            Dim xGridWidth As Int32 = 0
+            Dim yGridWidth As Int32 = 0
             Dim xAdjBottom As Int32 = 0
             Dim xAdjTop As Int32 = 0
             For idx = numXMax To 0 Step -1
