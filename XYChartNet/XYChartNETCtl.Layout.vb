@@ -241,7 +241,7 @@ Partial Public Class XYChartNETCtl
             gstrErrLastAction = "ControlsAboveGraph"
             ' Accomodate Title above the graph
             Dim ControlsAboveGraph As Int32 = tbTop
-            Dim titleTop As Int32
+            Dim titleSpaceHeight As Int32
             Dim lineTop As Int32
             Dim topPadding As Int32
 
@@ -821,29 +821,29 @@ Partial Public Class XYChartNETCtl
                             End If
                         Case PositionOptions.poLeft
                             ' Height is limited to the space available between the borders and toolbars.
-                            titleTop = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
+                            titleSpaceHeight = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
                             lineTop = gChartBorderThickness + tbTop
                             TitleLabel.Left = tbLeft + gChartBorderThickness + 3
                             TitleLabel.Width = m_Title.Font.Height
                             TitleLabel.Height = CInt(gScaleGraphics.MeasureString(m_Title.Label, m_Title.Font).Width) + 1
-                            If TitleLabel.Height > titleTop Then
+                            If TitleLabel.Height > titleSpaceHeight Then
                                 TitleLabel.Top = lineTop
-                                TitleLabel.Height = titleTop
+                                TitleLabel.Height = titleSpaceHeight
                             Else
-                                TitleLabel.Top = CInt(lineTop + titleTop / 2 - TitleLabel.Height / 2)
+                                TitleLabel.Top = CInt(lineTop + titleSpaceHeight / 2 - TitleLabel.Height / 2)
                             End If
                         Case PositionOptions.poRight
                             ' Height is limited to the space available between the borders and toolbars.
-                            titleTop = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
+                            titleSpaceHeight = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
                             lineTop = gChartBorderThickness + tbTop
                             TitleLabel.Width = m_Title.Font.Height
                             TitleLabel.Left = gCCWidth - (tbRight + gChartBorderThickness + 3) - TitleLabel.Width
                             TitleLabel.Height = CInt(gScaleGraphics.MeasureString(m_Title.Label, m_Title.Font).Width) + 1
-                            If TitleLabel.Height > titleTop Then
+                            If TitleLabel.Height > titleSpaceHeight Then
                                 TitleLabel.Top = lineTop
-                                TitleLabel.Height = titleTop
+                                TitleLabel.Height = titleSpaceHeight
                             Else
-                                TitleLabel.Top = CInt(lineTop + titleTop / 2 - TitleLabel.Height / 2)
+                                TitleLabel.Top = CInt(lineTop + titleSpaceHeight / 2 - TitleLabel.Height / 2)
                             End If
                         Case PositionOptions.poBottom
                             TitleLabel.Height = m_Title.Font.Height
