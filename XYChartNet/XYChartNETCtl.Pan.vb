@@ -284,7 +284,7 @@ Partial Public Class XYChartNETCtl
         Dim yRange As Double
         Dim yStartIndex As Integer
         Dim ynIndex As Integer
-        Dim ys As Integer
+        Dim yEndIndex As Integer
         Dim dMinLogY, dMaxLogY As Double
         Dim dMinY, dMaxY As Double
         Dim iYMinMaxIndex As Integer
@@ -304,11 +304,11 @@ Partial Public Class XYChartNETCtl
                 ' PanIndex is a stack index here. The stack's scales are the contiguous run that
                 ' starts at ArrYStackYScaleStart(PanIndex).
                 yStartIndex = ArrYStackYScaleStart(PanIndex)
-                ys = yStartIndex + m_YStack(PanIndex).NumYScales - 1
+                yEndIndex = yStartIndex + m_YStack(PanIndex).NumYScales - 1
                 iYMinMaxIndex = yStartIndex
             Else
                 yStartIndex = 0
-                ys = m_NumYScales - 1
+                yEndIndex = m_NumYScales - 1
                 iYMinMaxIndex = 0
             End If
 
@@ -371,7 +371,7 @@ Partial Public Class XYChartNETCtl
 
 
             'Update all y scales
-            For ynIndex = yStartIndex + 1 To ys
+            For ynIndex = yStartIndex + 1 To yEndIndex
                 ' Starts after the leading scale, which is already placed. Scales whose absolute
                 ' min and max both equal 0.1 are skipped, as in SyncAllXScales.
                 gstrErrLastAction = "Sync all - Set min and max Y for scale index " & ynIndex & ", graph index = " & PanIndex
@@ -484,7 +484,7 @@ Partial Public Class XYChartNETCtl
         Dim xRange, xRangeTemp As Double
         Dim yRange, yRangeTemp As Double
         Dim yStartIndex As Integer
-        Dim ys As Integer
+        Dim yEndIndex As Integer
         Dim ynIndex As Integer
         Dim ytmp, xtmp As Double
         Dim xnIndex As Integer
@@ -549,11 +549,11 @@ Partial Public Class XYChartNETCtl
 
                     If m_YStacking Then
                         yStartIndex = ArrYStackYScaleStart(PanIndex)
-                        ys = yStartIndex + m_YStack(PanIndex).NumYScales - 1
+                        yEndIndex = yStartIndex + m_YStack(PanIndex).NumYScales - 1
                         iYMinMaxIndex = yStartIndex
                     Else
                         yStartIndex = 0
-                        ys = m_NumYScales - 1
+                        yEndIndex = m_NumYScales - 1
                         iYMinMaxIndex = 0
                     End If
 
@@ -565,7 +565,7 @@ Partial Public Class XYChartNETCtl
 
                     ' Starts at the stack's first scale, since none of its scales has moved yet,
                     ' unlike the loop in SyncAllYScales.
-                    For ynIndex = yStartIndex To ys
+                    For ynIndex = yStartIndex To yEndIndex
                         If YLogScale(ynIndex) Then
                             yRange = MaxLogY(ynIndex) - MinLogY(ynIndex)
                         Else
