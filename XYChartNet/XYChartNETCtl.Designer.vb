@@ -305,21 +305,12 @@ Partial Public Class XYChartNETCtl
     End Function
 
     Public Function GetVersionMajor() As Integer
-        Dim iMajor As Integer
-
-        ' Version.Major is already an Integer, so CInt does not change the value.
-        iMajor = CInt(Me.GetType().Assembly.GetName.Version.Major)
-
-        Return iMajor
+        Return Me.GetType().Assembly.GetName.Version.Major
 
     End Function
 
     Public Function GetVersionMinor() As Integer
-        Dim iMinor As Integer
-
-        iMinor = CInt(Me.GetType().Assembly.GetName.Version.Minor)
-
-        Return iMinor
+        Return Me.GetType().Assembly.GetName.Version.Minor
 
     End Function
 

@@ -216,8 +216,8 @@ Partial Public Class XYChartNETCtl
             ClearChartImage()
 
             ' Accommodate the x scales at the bottom and at the top
-            Dim tmpXScales As Int32 = 1 - 1
-            Dim tmpYScales As Int32 = 1 - 1
+            Dim xGridWidth As Int32 = 0
+            Dim yGridWidth As Int32 = 0
             Dim xAdjBottom As Int32 = 0
             Dim xAdjTop As Int32 = 0
             For idx = numXMax To 0 Step -1
@@ -241,7 +241,7 @@ Partial Public Class XYChartNETCtl
             gstrErrLastAction = "ControlsAboveGraph"
             ' Accomodate Title above the graph
             Dim ControlsAboveGraph As Int32 = tbTop
-            Dim titleTop As Int32
+            Dim titleSpaceHeight As Int32
             Dim lineTop As Int32
             Dim topPadding As Int32
 
@@ -307,9 +307,9 @@ Partial Public Class XYChartNETCtl
                             ' plot, and each later one 6 pixels closer to the plot, so scale 0
                             ' ends up next to the plot. maxIdx holds the previously placed
                             ' scale and is read only after firstPass is cleared.
-                            XScaleNLabel(p).Top = CInt(gCCHeight - gChartBorderThickness - XScaleNLabel(p).Height - ControlsBelowGraph + xAdjBottom)
+                            XScaleNLabel(p).Top = gCCHeight - gChartBorderThickness - XScaleNLabel(p).Height - ControlsBelowGraph + xAdjBottom
                         Else
-                            XScaleNLabel(p).Top = CInt(XScaleNLabel(maxIdx).Top - XScaleNLabel(p).Height - 6)
+                            XScaleNLabel(p).Top = XScaleNLabel(maxIdx).Top - XScaleNLabel(p).Height - 6
                         End If
                         maxIdx = idx
                     Else
@@ -318,9 +318,9 @@ Partial Public Class XYChartNETCtl
                             firstPassRight = False
                             ' Same order above the plot: the highest visible index sits at the
                             ' top of the band, and later ones stack downward toward the plot.
-                            XScaleNLabel(p).Top = CInt(gChartBorderThickness + ControlsAboveGraph - xAdjTop)
+                            XScaleNLabel(p).Top = gChartBorderThickness + ControlsAboveGraph - xAdjTop
                         Else
-                            XScaleNLabel(p).Top = CInt(XScaleNLabel(rightIdx).Top + XScaleNLabel(rightIdx).Height + 6)
+                            XScaleNLabel(p).Top = XScaleNLabel(rightIdx).Top + XScaleNLabel(rightIdx).Height + 6
                         End If
                         rightIdx = idx
                     End If
@@ -405,7 +405,7 @@ Partial Public Class XYChartNETCtl
                             GraphPicture(stackIdx).Height = 0
                         Else
                             heightPercentage = m_YStack(idx).HeightPercentage
-                            If heightPercentage > 100 - cumulutiveHeightPercentage Then heightPercentage = CType(100 - cumulutiveHeightPercentage, Single)
+                            If heightPercentage > 100 - cumulutiveHeightPercentage Then heightPercentage = 100 - cumulutiveHeightPercentage
                             GraphPicture(stackIdx).Height = CType((heightPercentage * (gCCHeight - fullChartHeight)) / 100, Int32)
                             cumulutiveHeightPercentage = cumulutiveHeightPercentage + heightPercentage
                         End If
@@ -456,7 +456,7 @@ Partial Public Class XYChartNETCtl
                     If ArrYStacks(i) = True Then
                         maxYScaleIdx = yScaleIndex + m_YStack(i).NumYScales - 1
                         For stackIndex = yScaleIndex To maxYScaleIdx
-                            tmpYScales = CType(m_YAxis(stackIndex).Grid.LineWidth, Int32)
+                            yGridWidth = CType(m_YAxis(stackIndex).Grid.LineWidth, Int32)
                             idx = stackIndex
                             ' The y scale control reaches xScaleOffset above the plot interior
                             ' and xScaleOffset minus xLabelOffset below it. It is shrunk by
@@ -464,17 +464,17 @@ Partial Public Class XYChartNETCtl
                             ' overhang the plot. For example, gScaleTop 50, gScaleHeight 300,
                             ' offsets 8 and 3 and a 2-pixel grid give Top 43 and Height 311.
                             YScaleNLabel(stackIndex).Top = _
-                                (gScaleTop(i) - typYScale(idx).Properties.xScaleOffset + (tmpYScales \ 2))
+                                (gScaleTop(i) - typYScale(idx).Properties.xScaleOffset + (yGridWidth \ 2))
                             YScaleNLabel(stackIndex).Height = _
-                                gScaleHeight(i) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - tmpYScales
+                                gScaleHeight(i) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - yGridWidth
                         Next
                     End If
                 Next
             Else
                 For idx = 0 To numYMax
-                    tmpYScales = CType(m_YAxis(idx).Grid.LineWidth, Int32)
-                    YScaleNLabel(idx).Top = CInt(gScaleTop(0) - typYScale(idx).Properties.xScaleOffset + (tmpYScales \ 2))
-                    YScaleNLabel(idx).Height = CInt(gScaleHeight(0) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - tmpYScales)
+                    yGridWidth = CType(m_YAxis(idx).Grid.LineWidth, Int32)
+                    YScaleNLabel(idx).Top = gScaleTop(0) - typYScale(idx).Properties.xScaleOffset + (yGridWidth \ 2)
+                    YScaleNLabel(idx).Height = gScaleHeight(0) + (typYScale(idx).Properties.xScaleOffset * 2 - typYScale(idx).Properties.xLabelOffset) - yGridWidth
                 Next
             End If
             For idx = 0 To numYMax
@@ -673,11 +673,11 @@ Partial Public Class XYChartNETCtl
                                         ' outermost; each later one is placed 6 pixels to the
                                         ' right of the one before.
                                         YScaleNLabel(i).Left = _
-                                            CInt(gChartBorderThickness + xLeft - maxLeftLabelWidth(idx))
+                                            gChartBorderThickness + xLeft - maxLeftLabelWidth(idx)
                                     Else
                                         firstYscaleIdx = maxLeftIdx
-                                        YScaleNLabel(i).Left = CInt(YScaleNLabel(firstYscaleIdx).Left + _
-                                        YScaleNLabel(firstYscaleIdx).Width + 6)
+                                        YScaleNLabel(i).Left = YScaleNLabel(firstYscaleIdx).Left + _
+                                        YScaleNLabel(firstYscaleIdx).Width + 6
                                     End If
                                     maxLeftIdx = i
                                 Else
@@ -690,10 +690,10 @@ Partial Public Class XYChartNETCtl
                                         ' scrollbar. Each later, lower-index scale is placed 6
                                         ' pixels to its left.
                                         YScaleNLabel(lastYScaleIdx).Left = _
-                                            CInt(gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightLabelWidth(idx) - YScaleNLabel(lastYScaleIdx).Width)
+                                            gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightLabelWidth(idx) - YScaleNLabel(lastYScaleIdx).Width
                                     Else
-                                        YScaleNLabel(lastYScaleIdx).Left = CInt(YScaleNLabel(minRightIdx).Left - _
-                                        YScaleNLabel(lastYScaleIdx).Width - 6)
+                                        YScaleNLabel(lastYScaleIdx).Left = YScaleNLabel(minRightIdx).Left - _
+                                        YScaleNLabel(lastYScaleIdx).Width - 6
                                     End If
                                     minRightIdx = i
                                 End If
@@ -716,10 +716,10 @@ Partial Public Class XYChartNETCtl
                         If YScale.Position = ScalePositionOptions.spLeftOrBottom Then
                             If firstPass = True Then
                                 firstPass = False
-                                YScaleNLabel(idx).Left = CInt(gChartBorderThickness + xLeft - maxLeftWidth)
+                                YScaleNLabel(idx).Left = gChartBorderThickness + xLeft - maxLeftWidth
                             Else
                                 prevLeftIdx = maxLeftIdx
-                                YScaleNLabel(idx).Left = CInt(YScaleNLabel(prevLeftIdx).Left + YScaleNLabel(prevLeftIdx).Width + 6)
+                                YScaleNLabel(idx).Left = YScaleNLabel(prevLeftIdx).Left + YScaleNLabel(prevLeftIdx).Width + 6
                             End If
                             maxLeftIdx = idx
                         Else
@@ -727,9 +727,9 @@ Partial Public Class XYChartNETCtl
                             If firstPassRight = True Then
                                 firstPassRight = False
                                 YScaleNLabel(minRightIdx).Left = _
-                                    CInt(gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightWidth - YScaleNLabel(minRightIdx).Width)
+                                    gCCWidth - gChartBorderThickness - xRight + cWidth + maxRightWidth - YScaleNLabel(minRightIdx).Width
                             Else
-                                YScaleNLabel(minRightIdx).Left = CInt(YScaleNLabel(maxRightIdx).Left - YScaleNLabel(minRightIdx).Width - 6)
+                                YScaleNLabel(minRightIdx).Left = YScaleNLabel(maxRightIdx).Left - YScaleNLabel(minRightIdx).Width - 6
                             End If
                             maxRightIdx = idx
                         End If
@@ -783,14 +783,14 @@ Partial Public Class XYChartNETCtl
             ' the plot.
             gstrErrLastAction = "Set X Scales width"
             For idx = numXMax To 0 Step -1
-                tmpXScales = CType(m_XAxis(idx).Grid.LineWidth, Int32)
+                xGridWidth = CType(m_XAxis(idx).Grid.LineWidth, Int32)
                 xScaleOffset = typXScale(idx).Properties.xScaleOffset
                 ' Same pattern as the y scales: the x scale extends xScaleOffset past each
                 ' side of the plot interior, less the grid line width. For example, a plot 400
                 ' wide at left 60 with no border, offset 10 and a 1-pixel grid gives Width 419
                 ' and Left 50.
-                XScaleNLabel(idx).Width = startWidth + xScaleOffset * 2 - (gPlotBorderThickness * 2) - tmpXScales
-                XScaleNLabel(idx).Left = startLeft + gPlotBorderThickness - xScaleOffset + (tmpXScales \ 2)
+                XScaleNLabel(idx).Width = startWidth + xScaleOffset * 2 - (gPlotBorderThickness * 2) - xGridWidth
+                XScaleNLabel(idx).Left = startLeft + gPlotBorderThickness - xScaleOffset + (xGridWidth \ 2)
             Next
             ' This function must be placed after the call to the function above, otherwise, the offsets
             ' are incorrect because they are called based on the size of XScaleNLabel.Width.
@@ -821,29 +821,29 @@ Partial Public Class XYChartNETCtl
                             End If
                         Case PositionOptions.poLeft
                             ' Height is limited to the space available between the borders and toolbars.
-                            titleTop = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
+                            titleSpaceHeight = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
                             lineTop = gChartBorderThickness + tbTop
                             TitleLabel.Left = tbLeft + gChartBorderThickness + 3
                             TitleLabel.Width = m_Title.Font.Height
                             TitleLabel.Height = CInt(gScaleGraphics.MeasureString(m_Title.Label, m_Title.Font).Width) + 1
-                            If TitleLabel.Height > titleTop Then
+                            If TitleLabel.Height > titleSpaceHeight Then
                                 TitleLabel.Top = lineTop
-                                TitleLabel.Height = titleTop
+                                TitleLabel.Height = titleSpaceHeight
                             Else
-                                TitleLabel.Top = CInt(lineTop + titleTop / 2 - TitleLabel.Height / 2)
+                                TitleLabel.Top = CInt(lineTop + titleSpaceHeight / 2 - TitleLabel.Height / 2)
                             End If
                         Case PositionOptions.poRight
                             ' Height is limited to the space available between the borders and toolbars.
-                            titleTop = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
+                            titleSpaceHeight = gCCHeight - (gChartBorderThickness * 2) - (tbTop + tbBottom)
                             lineTop = gChartBorderThickness + tbTop
                             TitleLabel.Width = m_Title.Font.Height
                             TitleLabel.Left = gCCWidth - (tbRight + gChartBorderThickness + 3) - TitleLabel.Width
                             TitleLabel.Height = CInt(gScaleGraphics.MeasureString(m_Title.Label, m_Title.Font).Width) + 1
-                            If TitleLabel.Height > titleTop Then
+                            If TitleLabel.Height > titleSpaceHeight Then
                                 TitleLabel.Top = lineTop
-                                TitleLabel.Height = titleTop
+                                TitleLabel.Height = titleSpaceHeight
                             Else
-                                TitleLabel.Top = CInt(lineTop + titleTop / 2 - TitleLabel.Height / 2)
+                                TitleLabel.Top = CInt(lineTop + titleSpaceHeight / 2 - TitleLabel.Height / 2)
                             End If
                         Case PositionOptions.poBottom
                             TitleLabel.Height = m_Title.Font.Height
@@ -869,7 +869,7 @@ Partial Public Class XYChartNETCtl
                     ' The horizontal scrollbar sits under the last visible stack, and each
                     ' vertical scrollbar matches its stack's top and height at the plot's
                     ' right edge.
-                    .Top = CInt(GraphPicture(LastYStackIndex).Top + GraphPicture(LastYStackIndex).Height)
+                    .Top = GraphPicture(LastYStackIndex).Top + GraphPicture(LastYStackIndex).Height
                     .Left = startLeft
                     .Width = startWidth
                 End With
@@ -898,7 +898,7 @@ Partial Public Class XYChartNETCtl
                 Next
             Else
                 With HScroll1
-                    .Top = CInt(startTop + startHeight)
+                    .Top = startTop + startHeight
                     .Left = startLeft
                     .Width = startWidth
                 End With
