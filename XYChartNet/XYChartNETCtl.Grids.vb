@@ -148,23 +148,23 @@ Partial Public Class XYChartNETCtl
                         lColorMajor = .LineColor
                     End With
                 End With
-                ' 1 is the custom line option. Scales with any other option draw no grid.
-                If lVisibleMajor = 1 Then    'line option is custom
+                ' Scales with any line option other than custom draw no grid.
+                If lVisibleMajor = LineOptions.loCustom Then
                     With gMyPen 'pen dimensions
                         .Color = lColorMajor
                         .Width = CType(lLineWidthMajor, Single)
                         ' Styles outside 1..5 keep the dash style left by the previous scale or
                         ' the default solid.
                         Select Case iLineStyleMajor
-                            Case 1
+                            Case StyleOptions.soSolid
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.Solid
-                            Case 2
+                            Case StyleOptions.soDash
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
-                            Case 3
+                            Case StyleOptions.soDot
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.Dot
-                            Case 4
+                            Case StyleOptions.soDashDot
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.DashDot
-                            Case 5
+                            Case StyleOptions.soDashDotDot
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.DashDotDot
                         End Select
                     End With
@@ -339,20 +339,20 @@ Partial Public Class XYChartNETCtl
                         lColorMajor = .LineColor
                     End With
                 End With
-                If lVisibleMajor = 1 Then    'line option is custom
+                If lVisibleMajor = LineOptions.loCustom Then
                     With gMyPen 'pen dimensions
                         .Color = lColorMajor
                         .Width = CType(lLineWidthMajor, Single)
                         Select Case iLineStyleMajor
-                            Case 1
+                            Case StyleOptions.soSolid
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.Solid
-                            Case 2
+                            Case StyleOptions.soDash
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.Dash
-                            Case 3
+                            Case StyleOptions.soDot
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.Dot
-                            Case 4
+                            Case StyleOptions.soDashDot
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.DashDot
-                            Case 5
+                            Case StyleOptions.soDashDotDot
                                 .DashStyle = System.Drawing.Drawing2D.DashStyle.DashDotDot
                         End Select
                     End With
