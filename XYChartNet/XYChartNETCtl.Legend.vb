@@ -61,18 +61,17 @@ Partial Public Class XYChartNETCtl
                         iWidth = .LineWidth
                         Select Case .LineStyle
                             Case StyleOptions.soSolid
-                                ' These numbers equal the DashStyle values Solid, Dash, Dot,
-                                ' DashDot and DashDotDot, which the pen's DashStyle receives
-                                ' below. A style not listed leaves 0, a solid line.
-                                iStyle = 0
+                                ' The pen's DashStyle receives iStyle below. A style not listed
+                                ' leaves 0, which is DashStyle.Solid.
+                                iStyle = DashStyle.Solid
                             Case StyleOptions.soDash
-                                iStyle = 1
+                                iStyle = DashStyle.Dash
                             Case StyleOptions.soDot
-                                iStyle = 2
+                                iStyle = DashStyle.Dot
                             Case StyleOptions.soDashDot
-                                iStyle = 3
+                                iStyle = DashStyle.DashDot
                             Case StyleOptions.soDashDotDot
-                                iStyle = 4
+                                iStyle = DashStyle.DashDotDot
                         End Select
                     End If
                 End With
