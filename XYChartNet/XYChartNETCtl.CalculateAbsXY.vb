@@ -268,7 +268,7 @@ Partial Public Class XYChartNETCtl
                     lNumObservations = .NumSamples
                 End With
 
-                With CType(m_YAxis(yInd).Scale, C_YScale)
+                With m_YAxis(yInd).Scale
                     dScaleFactor = .ScaleFactor
                     If .ScaleMode = ScaleModes.smAuto Then
                         For lTempScaleIndex = 0 To lNumObservations - 1
@@ -303,7 +303,7 @@ Partial Public Class XYChartNETCtl
                     lNumObservations = .NumSamples
                     bYValuesAlwaysIncreasing = .YValuesAlwaysIncreasing
                 End With
-                With CType(m_YAxis(yInd).Scale, C_YScale)
+                With m_YAxis(yInd).Scale
                     dScaleFactor = .ScaleFactor
 
                     If .ScaleMode = ScaleModes.smAuto Then 'Y min/max must be set by code
@@ -398,7 +398,7 @@ Partial Public Class XYChartNETCtl
                     typYScale(lTempScaleIndex).Properties.bLog = YLogScale(i)
                 Else
                     gstrErrLastAction = "Set manual abs min and max"
-                    With CType(m_YAxis(i).Scale, C_YScale)
+                    With m_YAxis(i).Scale
                         dMinVal = .ScaleManualMin
                         dMaxVal = .ScaleManualMax
                         dScaleFactor = .ScaleFactor

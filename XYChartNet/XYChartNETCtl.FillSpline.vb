@@ -134,7 +134,7 @@ Partial Public Class XYChartNETCtl
                 iYScale = .YScale
                 iNumSamples = .NumSamples
                 bStairMode = .StairMode
-                sSplineTension = CSng(.SplineTension)
+                sSplineTension = .SplineTension
             End With
 
             lXSclFctr = m_XAxis(iXScale).Scale.ScaleFactor
@@ -161,7 +161,7 @@ Partial Public Class XYChartNETCtl
                     If sXValue = dProfXValue Then
                         gstrErrLastAction = "x values match"
                         'x-value match
-                        sProfYValue = CDbl(.yData(iLeftIdx) * lYSclFctr)
+                        sProfYValue = .yData(iLeftIdx) * lYSclFctr
                         ProfileYValue = CStr(sProfYValue)
                     Else
                         'x-value does not match the x values in the log array
@@ -393,7 +393,7 @@ EndInterpolate:                                 'exit point
                 bFillHorizontal = .FillHorizontal
                 ' Half the line width, rounded up. For example, width 3 gives 1 + 1 = 2 and width
                 ' 4 gives 2 + 0 = 2.
-                iMinPenError = CInt(CInt((.LineWidth)) \ 2) + CInt((.LineWidth)) Mod 2
+                iMinPenError = CInt(.LineWidth) \ 2 + CInt(.LineWidth) Mod 2
                 If bFillHorizontal = True Then
 
                     'horizontal line
@@ -521,7 +521,7 @@ EndInterpolate:                                 'exit point
                 iMyLastPolyPtIdx = UBound(fillPts)
                 iMylastPtIdx = UBound(.FillPoints)
                 bFillHorizontal = .FillHorizontal
-                iMinPenError = CInt(CInt((.LineWidth)) \ 2) + CInt((.LineWidth)) Mod 2
+                iMinPenError = CInt(.LineWidth) \ 2 + CInt(.LineWidth) Mod 2
                 If bFillHorizontal = True Then
 
                     'horizontal line
@@ -732,11 +732,11 @@ EndInterpolate:                                 'exit point
             'through the first and last data points, but rather runs from pt2 to ptN-1
 
             'set extra left side point
-            Pt(0).X = CSng(myPts(0).X - (myPts(1).X - myPts(0).X))
+            Pt(0).X = myPts(0).X - (myPts(1).X - myPts(0).X)
             Pt(0).Y = myPts(0).Y
 
             'append array of data points
-            Pt((myNumPts + 1)).X = CSng(myPts((myNumPts - 1)).X + ((myPts((myNumPts - 1)).X - myPts((myNumPts - 2)).X)))
+            Pt((myNumPts + 1)).X = myPts((myNumPts - 1)).X + ((myPts((myNumPts - 1)).X - myPts((myNumPts - 2)).X))
             Pt((myNumPts + 1)).Y = myPts((myNumPts - 1)).Y
 
             For ptIdx = 0 To (myNumPts - 1)

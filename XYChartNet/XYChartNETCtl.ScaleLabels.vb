@@ -697,7 +697,7 @@ Partial Public Class XYChartNETCtl
         ' All three channels must be at most 120 for a white border, so the byte order of the OLE
         ' value does not change the result. Example: back colour (100, 100, 100) gives white,
         ' (200, 100, 100) gives black.
-        Blu = CInt(lngColor And &HFF)
+        Blu = lngColor And &HFF
         Gre = CInt(CDbl(lngColor And &HFF00) / 256)
         Red = CInt(CDbl(lngColor And &HFF0000) / 65536)
 
