@@ -696,24 +696,21 @@ Partial Public Class XYChartNETCtl
 #End Region
     Private Sub CalcXScaleHeight(ByVal iScale As Integer)
         Dim i As Integer, lLabelLines As Integer
-        Dim lCalcScaleIndex As Integer
 
-        lCalcScaleIndex = iScale
-
-        If typXScale(lCalcScaleIndex).Properties.dScaleWidth = 0 Then 'this is a new scale so calculate its size
-            i = 8 + typXScale(lCalcScaleIndex).Properties.ScaleFont.Height
+        If typXScale(iScale).Properties.dScaleWidth = 0 Then 'this is a new scale so calculate its size
+            i = 8 + typXScale(iScale).Properties.ScaleFont.Height
 
             lLabelLines = 0
-            If typXScale(lCalcScaleIndex).Properties.Label.LabelText <> "" Then
+            If typXScale(iScale).Properties.Label.LabelText <> "" Then
                 lLabelLines = 1
                 ' Any line break counts as two label lines. More breaks still count as two.
-                If InStr(typXScale(lCalcScaleIndex).Properties.Label.LabelText, vbCrLf) > 0 Then lLabelLines = 2
+                If InStr(typXScale(iScale).Properties.Label.LabelText, vbCrLf) > 0 Then lLabelLines = 2
             End If
 
-            i = i + typXScale(lCalcScaleIndex).Properties.Label.LabelFont.Height * lLabelLines
+            i = i + typXScale(iScale).Properties.Label.LabelFont.Height * lLabelLines
             XScaleNLabel(iScale).Height = i
         Else
-            XScaleNLabel(iScale).Height = CInt(typXScale(lCalcScaleIndex).Properties.dScaleWidth)
+            XScaleNLabel(iScale).Height = CInt(typXScale(iScale).Properties.dScaleWidth)
         End If
     End Sub
     ''' <summary>

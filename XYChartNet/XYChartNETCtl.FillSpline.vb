@@ -513,7 +513,6 @@ EndInterpolate:                                 'exit point
         Dim M As Integer
         Dim limit As Integer
         Dim ptIdx7 As Integer
-        Dim ptIdx8 As Integer
 
         With myProfile
             If .FillEnabled = True Then
@@ -590,9 +589,8 @@ EndInterpolate:                                 'exit point
                 SplineStepCnt2 = UBound(SplInpPts) - 1
 
                 For ptIdx = 1 To UBound(fillPts) - 1
-                    ptIdx8 = ptIdx
-                    SplInpPts(ptIdx8).X = fillPts(ptIdx).X
-                    SplInpPts(ptIdx8).Y = fillPts(ptIdx).Y
+                    SplInpPts(ptIdx).X = fillPts(ptIdx).X
+                    SplInpPts(ptIdx).Y = fillPts(ptIdx).Y
                 Next
 
                 gstrErrLastAction = "Hermite Curve Interpolation"

@@ -483,7 +483,7 @@ Partial Public Class XYChartNETCtl
         Dim legLeft, legTop, legWidth As Integer
         Dim legHeight As Integer
         Dim strLabel, strProfileYValue As String
-        Dim iTemp, iNumDecimalPlaces, iAxisIndex, jInround As Integer
+        Dim iTemp, iNumDecimalPlaces As Integer
         Dim iXScaleIndex, iLegendRowIndex As Integer
         Dim LegendBackBrush As SolidBrush
 
@@ -680,11 +680,9 @@ Partial Public Class XYChartNETCtl
                         iOffset = iOffset + 1
                     End If
                     For pid = 0 To LegendDisplay(row).NumProfile - 1
-                        iAxisIndex = row
-                        jInround = pid
-                        iTemp = LegendDisplay(iAxisIndex).Profile(jInround).ProfileNum 'index of profile in profile collection
+                        iTemp = LegendDisplay(row).Profile(pid).ProfileNum 'index of profile in profile collection
                         ' The leading space separates the label from the sample image column.
-                        strLabel = " " & LegendDisplay(iAxisIndex).Profile(jInround).Label
+                        strLabel = " " & LegendDisplay(row).Profile(pid).Label
                         If m_Profile(iTemp).DisplayInLegend Then
                             If iOffset >= TopRowIndex And iOffset < (TopRowIndex + NumLegendRowsPerPage) Then
                                 'Add the Profile line and marker code to the DrawLine procedure and call it here
