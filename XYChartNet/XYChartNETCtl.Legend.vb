@@ -493,12 +493,10 @@ Partial Public Class XYChartNETCtl
 
             'Determine if the current object backcolor is dark, regardless red, green or blue.
             iColor = ColorTranslator.ToOle(m_BackColor)
-            ' ToOle packs the colour as 0x00BBGGRR, so the low byte holds red. Since the same
-            ' limit of 120 applies to all three channels, the result does not depend on which byte
-            ' each variable receives.
-            iBlue = (iColor And &HFF&)
+            ' ToOle packs the colour as 0x00BBGGRR, so the low byte holds red.
+            iRed = (iColor And &HFF&)
             iGreen = (iColor And &HFF00&) / &H100 '256
-            iRed = (iColor And &HFF0000) / &H10000 '65536
+            iBlue = (iColor And &HFF0000) / &H10000 '65536
             ' A dark background, e.g. RGB 100,100,100, gets a light gray border so the frame stays
             ' visible. A background with any channel above 120 gets black.
             If iBlue <= 120 And iGreen <= 120 And iRed <= 120 Then

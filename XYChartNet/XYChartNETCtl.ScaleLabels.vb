@@ -694,12 +694,12 @@ Partial Public Class XYChartNETCtl
         'get the rgb color of the toolbar so that we know what color to make the 
         'button border so that it shows up well.
         lngColor = ColorTranslator.ToOle(m_Toolbar.BackColor)
-        ' All three channels must be at most 120 for a white border, so the byte order of the OLE
-        ' value does not change the result. Example: back colour (100, 100, 100) gives white,
+        ' ToOle packs the colour as 0x00BBGGRR, so the low byte holds red. All three channels
+        ' must be at most 120 for a white border. Example: back colour (100, 100, 100) gives white,
         ' (200, 100, 100) gives black.
-        Blu = lngColor And &HFF
+        Red = lngColor And &HFF
         Gre = CInt(CDbl(lngColor And &HFF00) / 256)
-        Red = CInt(CDbl(lngColor And &HFF0000) / 65536)
+        Blu = CInt(CDbl(lngColor And &HFF0000) / 65536)
 
         ' A disabled button gets no border or tooltip, but it is still marked as hovered.
         If Enabled Then
