@@ -8,8 +8,8 @@ Partial Public Class XYChartNETCtl
 
     Private Sub DrawPlot()
         Try
-            Dim NumXScales As Integer
-            Dim NumYScales As Integer
+            Dim LastXScale As Integer
+            Dim LastYScale As Integer
             Dim LastProfile As Integer
             Dim K As Integer
             Dim XScaleFactor As Double
@@ -77,20 +77,20 @@ Partial Public Class XYChartNETCtl
             Dim XOnOff As Boolean
             Dim YOnOff As Boolean
             Dim StairMode As Boolean
-            Dim PenType As Integer
+            Dim PenWidth As Integer
             Dim CurProfile As Integer
-            Dim SplineChange As Single
+            Dim SplineTension As Single
 
             ' These hold the zero-based upper bounds. With no scales or profiles the loops below
             ' do not run.
-            NumXScales = m_NumXScales - 1
-            NumYScales = m_NumYScales - 1
+            LastXScale = m_NumXScales - 1
+            LastYScale = m_NumYScales - 1
             LastProfile = m_NumProfiles - 1
 
             ScaleRightPos = gScaleLeft + gScaleWidth
 
             ' determine minimum and maximum for all XScales in EU
-            For K = 0 To NumXScales
+            For K = 0 To LastXScale
                 ' Limits are cached per scale for the pixel mapping and for the crosshair position
                 ' at the end of this method.
                 With typXScale(K)
@@ -102,7 +102,7 @@ Partial Public Class XYChartNETCtl
             Next
 
             ' determine minimum and maximum for all YScales in EU
-            For K = 0 To NumYScales
+            For K = 0 To LastYScale
                 With typYScale(K)
                     MinY(K) = .Results.dAbsMin
                     MaxY(K) = .Results.dAbsMax
@@ -116,7 +116,7 @@ Partial Public Class XYChartNETCtl
 
             ' The span is taken in the same units the positions are mapped in: log limits for log
             ' scales, raw limits otherwise.
-            For K = 0 To NumXScales
+            For K = 0 To LastXScale
                 If XLogScale(K) = True Then
                     XGridSpan(K) = MaxLogX(K) - MinLogX(K)              ' determine total span between max & min in EU
                 Else
@@ -130,7 +130,7 @@ Partial Public Class XYChartNETCtl
                 End If
             Next
 
-            For K = 0 To NumYScales
+            For K = 0 To LastYScale
                 If YLogScale(K) = True Then
                     YGridSpan(K) = MaxLogY(K) - MinLogY(K)              ' determine total span between max & min in EU
                 Else
@@ -144,14 +144,14 @@ Partial Public Class XYChartNETCtl
             gstrErrLastAction = "Calc grid factor and increment"
 
             ' compute grid factor (index of pixels/unit) for each XScale
-            For K = 0 To NumXScales
+            For K = 0 To LastXScale
                 ' Pixels per engineering unit. Example: a width of 400 over a span of 200 gives 2.
                 ' On a log scale the span is in decades, so the factor is pixels per decade.
                 XGridFactor(K) = (CDbl(gScaleWidth) / XGridSpan(K))       ' for converting data to pixels
             Next
 
             ' compute grid factor (index of pixels/unit) for each YScale
-            For K = 0 To NumYScales
+            For K = 0 To LastYScale
                 ' Slot 0 is the default when y-scales are not stacked.
                 iScale = 0
                 If m_YStacking = True Then
@@ -168,7 +168,7 @@ Partial Public Class XYChartNETCtl
             gstrErrLastAction = "Init LegendDisplay"
 
             ' reset the legend entries of each YScale
-            For K = 0 To NumYScales
+            For K = 0 To LastYScale
                 ' The legend lists are rebuilt on every draw. Clearing the counts first stops
                 ' profiles from being listed twice across redraws.
                 LegendDisplay(K).NumProfile = 0
@@ -258,7 +258,7 @@ Partial Public Class XYChartNETCtl
                         Profile.SplineTension = 0.0!
                     End If
 
-                    SplineChange = Profile.SplineTension
+                    SplineTension = Profile.SplineTension
 
                     ' ScaleBottomPos belongs to this profile's stack slot. It is recomputed per
                     ' profile because stacked y-scales have different tops and heights.
@@ -274,9 +274,9 @@ Partial Public Class XYChartNETCtl
                     ' draw bars
                     gstrErrLastAction = "Draw bars for profile " & CStr(CurProfile) & ", x-scale " & CStr(XScaleBottomPos) & ", y-scale " & CStr(YScaleLeftPos)
                     If Profile.ChartFeatureType = ChartFeatureOptions.cfBar Then
-                        PenType = CType(Profile.BarBorderWidth, Integer)
+                        PenWidth = CType(Profile.BarBorderWidth, Integer)
                         gMyPen.Color = Profile.BarBorderColor
-                        gMyPen.Width = PenType
+                        gMyPen.Width = PenWidth
                         gMyPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Solid
                         gMySolidBrush.Color = Profile.BarFillColor
 
@@ -629,7 +629,7 @@ Partial Public Class XYChartNETCtl
                                             ' spline's neighbouring points for its shape. A
                                             ' segment that crosses an edge is not skipped here; it
                                             ' is clipped further down.
-                                            If SplineChange = 0 And (NextPixelX = CurPixelX And NextPixelY = CurPixelY Or (NextPixelX < gScaleLeft And CurPixelX < gScaleLeft) Or (NextPixelX > ScaleRightPos And CurPixelX > ScaleRightPos) Or (NextPixelY < gScaleTop(iScale) And CurPixelY < gScaleTop(iScale)) Or (NextPixelY > ScaleBottomPos And CurPixelY > ScaleBottomPos)) Or SplineChange > 0 And (NextPixelX = CurPixelX And NextPixelY = CurPixelY) Then
+                                            If SplineTension = 0 And (NextPixelX = CurPixelX And NextPixelY = CurPixelY Or (NextPixelX < gScaleLeft And CurPixelX < gScaleLeft) Or (NextPixelX > ScaleRightPos And CurPixelX > ScaleRightPos) Or (NextPixelY < gScaleTop(iScale) And CurPixelY < gScaleTop(iScale)) Or (NextPixelY > ScaleBottomPos And CurPixelY > ScaleBottomPos)) Or SplineTension > 0 And (NextPixelX = CurPixelX And NextPixelY = CurPixelY) Then
                                                 'check if this point is outside the graph's boundaries or all the same datapoint repeated
                                                 If Profile.FillEnabled And NumPoints > 0 Then
                                                     SampleOK = False   ' the next point is outside the boundaries, so we need to draw
@@ -962,7 +962,7 @@ Partial Public Class XYChartNETCtl
                                                 ' With a spline, end points are left unclipped so
                                                 ' the curve keeps its shape. The clip region cuts it
                                                 ' at the border.
-                                                If SplineChange = 0 Then
+                                                If SplineTension = 0 Then
                                                     If NextPixelX = CurPixelX Then
                                                         ' vertical line
                                                         If NextPixelY < gScaleTop(iScale) Then
@@ -1104,7 +1104,7 @@ Partial Public Class XYChartNETCtl
                                                             SampleOK = False
                                                         End If
                                                     End If
-                                                End If 'splineChange = 0?
+                                                End If 'SplineTension = 0?
 
                                                 ' When the new segment starts where the last one
                                                 ' ended, only its far end is appended, so the
@@ -1182,12 +1182,12 @@ Partial Public Class XYChartNETCtl
                                     ' A fill outline of a single point has no area, so nothing is
                                     ' drawn.
                                     If NumFillPoints > 1 Then
-                                        If SplineChange = 0 Then
+                                        If SplineTension = 0 Then
                                             gstrErrLastAction = "DrawFill"
                                             DrawFill(m_Profile(CurProfile))
                                         Else
                                             gstrErrLastAction = "DrawCardinalSplineFill"
-                                            DrawCardinalSplineFill(m_Profile(CurProfile), SplineChange)
+                                            DrawCardinalSplineFill(m_Profile(CurProfile), SplineTension)
                                         End If
                                     End If
                                 End If
@@ -1197,7 +1197,7 @@ Partial Public Class XYChartNETCtl
                                 If NumPoints > 1 Then
                                     ' shrink the array to the points in use
                                     ReDim Preserve ArrPoints(NumPoints - 1)
-                                    If SplineChange = 0 Then
+                                    If SplineTension = 0 Then
                                         gstrErrLastAction = "DrawLines"
                                         DrawStraightLines(gMyPen, ArrPoints)
                                     Else
@@ -1205,7 +1205,7 @@ Partial Public Class XYChartNETCtl
                                         gstrErrLastAction = "DrawCurve"
                                         ' The spline routine gets the point count along with the
                                         ' trimmed array and the tension.
-                                        DrawCardinalSpline(gMyPen, ArrPoints, NumPoints, SplineChange)
+                                        DrawCardinalSpline(gMyPen, ArrPoints, NumPoints, SplineTension)
                                     End If
                                 End If
                             Loop
