@@ -36,7 +36,7 @@ Partial Public Class XYChartNETCtl
         ' *
         ' ********************************************************************************
         Try
-            Dim moveto, lineto, dope As Double
+            Dim moveto, lineto, firstminor As Double
             Dim dMax, dMin, dScale, dMaxY, dMinY, dLogMinY, dLogScaleY, dScaleY, dScalePixelsY, dZPixels As Double
             Dim iCY As Double 'loop counter for minor ticks
             Dim dLeftX, dRightX, dTopY, dBottomY, dMajorTicksY As Integer
@@ -227,11 +227,11 @@ Partial Public Class XYChartNETCtl
                                     If dScaleY < cMINMINORSCALE Then dScaleY = cMINMINORSCALE
                                     If dMaxY > dMax Then useminor = dMax Else useminor = dMaxY - dScaleY
                                     If dMinY < dMin And Not (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY = 0) Then
-                                        dope = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
+                                        firstminor = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
                                     Else
-                                        dope = dMinY + dScaleY
+                                        firstminor = dMinY + dScaleY
                                     End If
-                                    For iCY = dope To useminor Step dScaleY
+                                    For iCY = firstminor To useminor Step dScaleY
                                         If invert Then
                                             lineto = (moveto - 1) + dScalePixelsY - (dScalePixelsY * (((Log10(iCY) - Log10(dMinY)) / (Log10(dMaxY) - Log10(dMinY)))))
                                         Else
@@ -270,11 +270,11 @@ Partial Public Class XYChartNETCtl
                                 If dMaxY > dMax Then useminor = dMax Else useminor = dMaxY - dScaleY
                                 'determines where to draw the first minor tick of X - it is next to the major tick
                                 If dMinY < dMin And Not (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY = 0) Then
-                                    dope = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
+                                    firstminor = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
                                 Else
-                                    dope = dMinY + dScaleY
+                                    firstminor = dMinY + dScaleY
                                 End If
-                                For iCY = dope To useminor Step dScaleY 'draw the minor ticks for the current major tick
+                                For iCY = firstminor To useminor Step dScaleY 'draw the minor ticks for the current major tick
                                     If invert Then
                                         lineto = (moveto - 1) - (dScalePixelsY * (((Log10(iCY) - Log10(dMinY)) / (Log10(dMaxY) - Log10(dMinY)))))
                                     Else
@@ -406,11 +406,11 @@ Partial Public Class XYChartNETCtl
                                     If dScaleY < cMINMINORSCALE Then dScaleY = cMINMINORSCALE
                                     If dMaxY > dMax Then useminor = dMax Else useminor = dMaxY - dScaleY
                                     If dMinY < dMin And Not (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY = 0) Then
-                                        dope = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
+                                        firstminor = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
                                     Else
-                                        dope = dMinY + dScaleY
+                                        firstminor = dMinY + dScaleY
                                     End If
-                                    For iCY = dope To useminor Step dScaleY
+                                    For iCY = firstminor To useminor Step dScaleY
                                         If invert Then
                                             lineto = (moveto - 1) - dScalePixelsY + (dScalePixelsY * (((Log10(iCY) - Log10(dMinY)) / (Log10(dMaxY) - Log10(dMinY)))))
                                         Else
@@ -446,11 +446,11 @@ Partial Public Class XYChartNETCtl
                                 If dMaxY > dMax Then useminor = dMax Else useminor = dMaxY - dScaleY
                                 'determines where to draw the first minor tick of Y - it is next to the major tick
                                 If dMinY < dMin And Not (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY = 0) Then
-                                    dope = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
+                                    firstminor = dMinY + (CDbl(FormatNumber((dMin - dMinY) / dScaleY, 0, TriState.True, TriState.False, TriState.True)) * dScaleY)
                                 Else
-                                    dope = dMinY + dScaleY
+                                    firstminor = dMinY + dScaleY
                                 End If
-                                For iCY = dope To useminor Step dScaleY 'draw the minor ticks for the current major tick
+                                For iCY = firstminor To useminor Step dScaleY 'draw the minor ticks for the current major tick
                                     If invert Then
                                         lineto = (moveto - 1) + (dScalePixelsY * (((Log10(iCY) - Log10(dMinY)) / (Log10(dMaxY) - Log10(dMinY)))))
                                     Else
