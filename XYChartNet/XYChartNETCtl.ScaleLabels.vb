@@ -38,7 +38,7 @@ Partial Public Class XYChartNETCtl
         Dim retWidth As Integer
         Dim i As Integer
         Dim tickString As String
-        Dim maxWidth As String = ""
+        Dim widestString As String = ""
         Dim profWidth As Integer = 0
         Dim maxProfWidth As Integer = 0
 
@@ -70,8 +70,8 @@ Partial Public Class XYChartNETCtl
                         profWidth = CInt(gScaleGraphics.MeasureString(tickString, profFont).Width)
                         'get the longest string
                         If profWidth > maxProfWidth Then
-                            maxWidth = tickString
-                            maxProfWidth = CInt(gScaleGraphics.MeasureString(maxWidth, profFont).Width)
+                            widestString = tickString
+                            maxProfWidth = CInt(gScaleGraphics.MeasureString(widestString, profFont).Width)
                         End If
 
                     Next
@@ -91,8 +91,8 @@ Partial Public Class XYChartNETCtl
                     profWidth = CInt(gScaleGraphics.MeasureString(tickString, profFont).Width)
                     'get the longest string
                     If profWidth > maxProfWidth Then
-                        maxWidth = tickString
-                        maxProfWidth = CInt(gScaleGraphics.MeasureString(maxWidth, profFont).Width)
+                        widestString = tickString
+                        maxProfWidth = CInt(gScaleGraphics.MeasureString(widestString, profFont).Width)
                     End If
 
                     tickString = FormatTickValue(.Properties.dMaxScroll, typYScale(iScale))
@@ -107,17 +107,17 @@ Partial Public Class XYChartNETCtl
                     profWidth = CInt(gScaleGraphics.MeasureString(tickString, profFont).Width)
                     'get the longest string
                     If profWidth > maxProfWidth Then
-                        maxWidth = tickString
+                        widestString = tickString
                     End If
 
 
                     ' The widest string is measured again at the end, because the branch just
-                    ' above updates maxWidth but not maxProfWidth.
-                    profWidth = CInt(gScaleGraphics.MeasureString(maxWidth, profFont).Width)
+                    ' above updates widestString but not maxProfWidth.
+                    profWidth = CInt(gScaleGraphics.MeasureString(widestString, profFont).Width)
                     ' maxProfWidth is reused here for the width in the legend font.
                     ' LegendProfValWidth is a running maximum shared by all scales and is never
                     ' lowered here.
-                    maxProfWidth = CInt(gScaleGraphics.MeasureString(maxWidth, LegendFont).Width)
+                    maxProfWidth = CInt(gScaleGraphics.MeasureString(widestString, LegendFont).Width)
                     If LegendProfValWidth < maxProfWidth Then
                         LegendProfValWidth = maxProfWidth
                     End If
@@ -197,7 +197,7 @@ Partial Public Class XYChartNETCtl
         Dim profFont As Font
         Dim retWidth As Integer
         Dim tickString As String
-        Dim maxWidth As String = ""
+        Dim widestString As String = ""
         Dim profWidth As Integer = 0
         Dim maxProfWidth As Integer = 0
         Dim dHeightOfEachTick As Double
@@ -246,8 +246,8 @@ Partial Public Class XYChartNETCtl
                             profWidth = CInt(gScaleGraphics.MeasureString(tickString, profFont).Width)
                             'get the longest string
                             If profWidth > maxProfWidth Then
-                                maxWidth = tickString
-                                maxProfWidth = CInt(gScaleGraphics.MeasureString(maxWidth, profFont).Width)
+                                widestString = tickString
+                                maxProfWidth = CInt(gScaleGraphics.MeasureString(widestString, profFont).Width)
                             End If
                         End If
                         'need to check the minor ticks
@@ -292,8 +292,8 @@ Partial Public Class XYChartNETCtl
                                     profWidth = CInt(gScaleGraphics.MeasureString(tickString, profFont).Width)
                                     'get the longest string
                                     If profWidth > maxProfWidth Then
-                                        maxWidth = tickString
-                                        maxProfWidth = CInt(gScaleGraphics.MeasureString(maxWidth, profFont).Width)
+                                        widestString = tickString
+                                        maxProfWidth = CInt(gScaleGraphics.MeasureString(widestString, profFont).Width)
                                     End If
                                 Next
                             End If
@@ -332,17 +332,17 @@ Partial Public Class XYChartNETCtl
                                 profWidth = CInt(gScaleGraphics.MeasureString(tickString, profFont).Width)
                                 'get the longest string
                                 If profWidth > maxProfWidth Then
-                                    maxWidth = tickString
-                                    maxProfWidth = CInt(gScaleGraphics.MeasureString(maxWidth, profFont).Width)
+                                    widestString = tickString
+                                    maxProfWidth = CInt(gScaleGraphics.MeasureString(widestString, profFont).Width)
                                 End If
 
                             Next
                         End If
                     Next
 
-                    profWidth = CInt(gScaleGraphics.MeasureString(maxWidth, profFont).Width)
+                    profWidth = CInt(gScaleGraphics.MeasureString(widestString, profFont).Width)
                     ' Same widest-label and legend-width rules as the linear scale.
-                    maxProfWidth = CInt(gScaleGraphics.MeasureString(maxWidth, LegendFont).Width)
+                    maxProfWidth = CInt(gScaleGraphics.MeasureString(widestString, LegendFont).Width)
                     If LegendProfValWidth < maxProfWidth Then
                         LegendProfValWidth = maxProfWidth
                     End If
