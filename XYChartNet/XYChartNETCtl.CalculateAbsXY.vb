@@ -442,7 +442,7 @@ Partial Public Class XYChartNETCtl
     ''' page setup, 7 print preview, 8 print. Crosshairs, zoom and pan are mutually exclusive modes.
     ''' </summary>
     Private Sub ToolBarButtonClick(ByVal toolbarButtonIdx As Integer)
-        Dim ll As Integer
+        Dim iGraphIndex As Integer
         Try
             gstrErrLastAction = ""
             ' Each click starts a fresh error sequence, so its first failure is reported as new.
@@ -473,15 +473,15 @@ Partial Public Class XYChartNETCtl
                             gstrErrLastAction = "RedrawGridsNPlot"
                             RedrawGridsNPlot(RedrawGridNPlotOptions.optCrossHairsSelect)
                         End If
-                        ll = 0
+                        iGraphIndex = 0
                         ' With stacked Y axes, the crosshair starts in the first stacked pane
                         ' rather than pane 0.
-                        If m_YStacking Then ll = FirstYStackIndex
+                        If m_YStacking Then iGraphIndex = FirstYStackIndex
                         ' Starts the crosshair at the centre of the plot area. For example, left
                         ' 50 and width 400 give X = 250.
                         XCrossHair = gScaleLeft + gScaleWidth / 2
-                        YCrossHair = gScaleTop(ll) + gScaleHeight(ll) / 2
-                        LastYIndex = ll
+                        YCrossHair = gScaleTop(iGraphIndex) + gScaleHeight(iGraphIndex) / 2
+                        LastYIndex = iGraphIndex
                         RaiseEvent CrossHairsSelected()
                     End If
                     'Set the toolbar and chart button states.  Redraw the toolbar
