@@ -445,7 +445,7 @@ Partial Public Class XYChartNETCtl
                             SampleNum = SampleNum + LastSampleStep
                         Loop
 
-                        ' tell PrintGrid to print this to legend
+                        ' tell DisplayLegend to print this to legend
                         gstrErrLastAction = "LegendDisplay " & CStr(YScaleLeftPos)
                         ' The legend gets one entry per profile. ProfileDrawn stops the line
                         ' section from adding a second entry for a profile already listed by the
@@ -1211,7 +1211,7 @@ Partial Public Class XYChartNETCtl
                             Loop
                         End If
 
-                        ' tell PrintGrid to print this to legend
+                        ' tell DisplayLegend to print this to legend
                         gstrErrLastAction = "LegendDisplay " & CStr(YScaleLeftPos)
                         ' This adds the entry only if the bar section did not already list the
                         ' profile.
@@ -1353,7 +1353,7 @@ Partial Public Class XYChartNETCtl
                             Next
                         End If
 
-                        ' tell PrintGrid to print this to legend
+                        ' tell DisplayLegend to print this to legend
                         If ProfileDrawn = False Then
                             With LegendDisplay(YScaleLeftPos)
                                 NumberOfProfilesInScale = .NumProfile
