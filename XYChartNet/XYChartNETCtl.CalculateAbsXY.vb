@@ -268,7 +268,7 @@ Partial Public Class XYChartNETCtl
                     lNumObservations = .NumSamples
                 End With
 
-                With CType(m_YAxis(yInd).Scale, C_YScale)
+                With m_YAxis(yInd).Scale
                     dScaleFactor = .ScaleFactor
                     If .ScaleMode = ScaleModes.smAuto Then
                         For lTempScaleIndex = 0 To lNumObservations - 1
@@ -303,7 +303,7 @@ Partial Public Class XYChartNETCtl
                     lNumObservations = .NumSamples
                     bYValuesAlwaysIncreasing = .YValuesAlwaysIncreasing
                 End With
-                With CType(m_YAxis(yInd).Scale, C_YScale)
+                With m_YAxis(yInd).Scale
                     dScaleFactor = .ScaleFactor
 
                     If .ScaleMode = ScaleModes.smAuto Then 'Y min/max must be set by code
@@ -398,7 +398,7 @@ Partial Public Class XYChartNETCtl
                     typYScale(lTempScaleIndex).Properties.bLog = YLogScale(i)
                 Else
                     gstrErrLastAction = "Set manual abs min and max"
-                    With CType(m_YAxis(i).Scale, C_YScale)
+                    With m_YAxis(i).Scale
                         dMinVal = .ScaleManualMin
                         dMaxVal = .ScaleManualMax
                         dScaleFactor = .ScaleFactor
@@ -442,7 +442,7 @@ Partial Public Class XYChartNETCtl
     ''' page setup, 7 print preview, 8 print. Crosshairs, zoom and pan are mutually exclusive modes.
     ''' </summary>
     Private Sub ToolBarButtonClick(ByVal toolbarButtonIdx As Integer)
-        Dim ll As Integer
+        Dim iGraphIndex As Integer
         Try
             gstrErrLastAction = ""
             ' Each click starts a fresh error sequence, so its first failure is reported as new.
@@ -473,15 +473,15 @@ Partial Public Class XYChartNETCtl
                             gstrErrLastAction = "RedrawGridsNPlot"
                             RedrawGridsNPlot(RedrawGridNPlotOptions.optCrossHairsSelect)
                         End If
-                        ll = 0
+                        iGraphIndex = 0
                         ' With stacked Y axes, the crosshair starts in the first stacked pane
                         ' rather than pane 0.
-                        If m_YStacking Then ll = FirstYStackIndex
+                        If m_YStacking Then iGraphIndex = FirstYStackIndex
                         ' Starts the crosshair at the centre of the plot area. For example, left
                         ' 50 and width 400 give X = 250.
                         XCrossHair = gScaleLeft + gScaleWidth / 2
-                        YCrossHair = gScaleTop(ll) + gScaleHeight(ll) / 2
-                        LastYIndex = ll
+                        YCrossHair = gScaleTop(iGraphIndex) + gScaleHeight(iGraphIndex) / 2
+                        LastYIndex = iGraphIndex
                         RaiseEvent CrossHairsSelected()
                     End If
                     'Set the toolbar and chart button states.  Redraw the toolbar
@@ -696,24 +696,21 @@ Partial Public Class XYChartNETCtl
 #End Region
     Private Sub CalcXScaleHeight(ByVal iScale As Integer)
         Dim i As Integer, lLabelLines As Integer
-        Dim lCalcScaleIndex As Integer
 
-        lCalcScaleIndex = iScale
-
-        If typXScale(lCalcScaleIndex).Properties.dScaleWidth = 0 Then 'this is a new scale so calculate its size
-            i = 8 + typXScale(lCalcScaleIndex).Properties.ScaleFont.Height
+        If typXScale(iScale).Properties.dScaleWidth = 0 Then 'this is a new scale so calculate its size
+            i = 8 + typXScale(iScale).Properties.ScaleFont.Height
 
             lLabelLines = 0
-            If typXScale(lCalcScaleIndex).Properties.Label.LabelText <> "" Then
+            If typXScale(iScale).Properties.Label.LabelText <> "" Then
                 lLabelLines = 1
                 ' Any line break counts as two label lines. More breaks still count as two.
-                If InStr(typXScale(lCalcScaleIndex).Properties.Label.LabelText, vbCrLf) > 0 Then lLabelLines = 2
+                If InStr(typXScale(iScale).Properties.Label.LabelText, vbCrLf) > 0 Then lLabelLines = 2
             End If
 
-            i = i + typXScale(lCalcScaleIndex).Properties.Label.LabelFont.Height * lLabelLines
+            i = i + typXScale(iScale).Properties.Label.LabelFont.Height * lLabelLines
             XScaleNLabel(iScale).Height = i
         Else
-            XScaleNLabel(iScale).Height = CInt(typXScale(lCalcScaleIndex).Properties.dScaleWidth)
+            XScaleNLabel(iScale).Height = CInt(typXScale(iScale).Properties.dScaleWidth)
         End If
     End Sub
     ''' <summary>

@@ -61,18 +61,17 @@ Partial Public Class XYChartNETCtl
                         iWidth = .LineWidth
                         Select Case .LineStyle
                             Case StyleOptions.soSolid
-                                ' These numbers equal the DashStyle values Solid, Dash, Dot,
-                                ' DashDot and DashDotDot, which the pen's DashStyle receives
-                                ' below. A style not listed leaves 0, a solid line.
-                                iStyle = 0
+                                ' The pen's DashStyle receives iStyle below. A style not listed
+                                ' leaves 0, which is DashStyle.Solid.
+                                iStyle = DashStyle.Solid
                             Case StyleOptions.soDash
-                                iStyle = 1
+                                iStyle = DashStyle.Dash
                             Case StyleOptions.soDot
-                                iStyle = 2
+                                iStyle = DashStyle.Dot
                             Case StyleOptions.soDashDot
-                                iStyle = 3
+                                iStyle = DashStyle.DashDot
                             Case StyleOptions.soDashDotDot
-                                iStyle = 4
+                                iStyle = DashStyle.DashDotDot
                         End Select
                     End If
                 End With
@@ -484,7 +483,7 @@ Partial Public Class XYChartNETCtl
         Dim legLeft, legTop, legWidth As Integer
         Dim legHeight As Integer
         Dim strLabel, strProfileYValue As String
-        Dim iTemp, iNumDecimalPlaces, iAxisIndex, jInround As Integer
+        Dim iTemp, iNumDecimalPlaces As Integer
         Dim iXScaleIndex, iLegendRowIndex As Integer
         Dim LegendBackBrush As SolidBrush
 
@@ -494,12 +493,10 @@ Partial Public Class XYChartNETCtl
 
             'Determine if the current object backcolor is dark, regardless red, green or blue.
             iColor = ColorTranslator.ToOle(m_BackColor)
-            ' ToOle packs the colour as 0x00BBGGRR, so the low byte holds red. Since the same
-            ' limit of 120 applies to all three channels, the result does not depend on which byte
-            ' each variable receives.
-            iBlue = (iColor And &HFF&)
+            ' ToOle packs the colour as 0x00BBGGRR, so the low byte holds red.
+            iRed = (iColor And &HFF&)
             iGreen = (iColor And &HFF00&) / &H100 '256
-            iRed = (iColor And &HFF0000) / &H10000 '65536
+            iBlue = (iColor And &HFF0000) / &H10000 '65536
             ' A dark background, e.g. RGB 100,100,100, gets a light gray border so the frame stays
             ' visible. A background with any channel above 120 gets black.
             If iBlue <= 120 And iGreen <= 120 And iRed <= 120 Then
@@ -681,11 +678,9 @@ Partial Public Class XYChartNETCtl
                         iOffset = iOffset + 1
                     End If
                     For pid = 0 To LegendDisplay(row).NumProfile - 1
-                        iAxisIndex = row
-                        jInround = pid
-                        iTemp = LegendDisplay(iAxisIndex).Profile(jInround).ProfileNum 'index of profile in profile collection
+                        iTemp = LegendDisplay(row).Profile(pid).ProfileNum 'index of profile in profile collection
                         ' The leading space separates the label from the sample image column.
-                        strLabel = " " & LegendDisplay(iAxisIndex).Profile(jInround).Label
+                        strLabel = " " & LegendDisplay(row).Profile(pid).Label
                         If m_Profile(iTemp).DisplayInLegend Then
                             If iOffset >= TopRowIndex And iOffset < (TopRowIndex + NumLegendRowsPerPage) Then
                                 'Add the Profile line and marker code to the DrawLine procedure and call it here
