@@ -3,19 +3,6 @@ Imports System.Math
 Partial Public Class XYChartNETCtl
     Inherits System.Windows.Forms.UserControl
 
-#Region "Constants"
-#End Region
-#Region "Variables, Properties"
-#End Region
-#Region "Events"
-#End Region
-#Region "Classes"
-#End Region
-#Region "Drawing Variables"
-#End Region
-#Region "ButtonClick Logic Flags"
-#End Region
-
     ''' <summary>
     ''' Works out every X and Y axis range from the profile data or the manual limits, then rebuilds
     ''' each scale. X must finish before Y starts. Any exception is logged with the last step

@@ -12,11 +12,6 @@ Partial Public Class XYChartNETCtl
 
 
 
-#Region " Member Variables "
-
-
-#End Region
-
 #Region " Private Methods "
 
     ''' <summary>

@@ -11,17 +11,6 @@ Imports System.ComponentModel.LicenseProviderAttribute
 #End Region
 Partial Public Class XYChartNETCtl
     Inherits System.Windows.Forms.UserControl
-#Region "Property Procedure Variables"
-    'This region contains variables used for the "system" XYChartNETCtl properties
-#End Region
-#Region "Private Control Variables"
-#Region "Generic Variables"
-    'This region contains variables used globally when drawing and printing
-#End Region
-#End Region
-#Region "Private Variables (DRAWCHART)"
-    'This region contains variables used to calculate drawing variables - they are used once when DrawChart is called
-#End Region
     ''' <summary>
     ''' Draws the default border lines, then the vertical lines for every X scale and the horizontal
     ''' lines for this panel's Y scales. The event is raised first on panel 0. Any exception is

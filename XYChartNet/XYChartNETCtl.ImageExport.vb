@@ -14,41 +14,9 @@ Imports System.Runtime.Serialization
 Partial Public Class XYChartNETCtl
     Inherits System.Windows.Forms.UserControl
 
-#Region " Constants "
-#End Region
-
-#Region " Private variables "
-    ' Chart variables
-    'errorhandler variables
-
-    'Chart drawing variables
-    'error handling
-
-    'toolbar variables
-
-
-#End Region
-
-#Region " Properties "
-
-
-#End Region
-
 #Region " Methods "
 
-#Region " Public Methods "
-
-#End Region
-
 #Region " Internal Methods "
-
-#Region " Begin Control Dependent Methods "
-
-#Region " Toolbar "
-
-#End Region
-
-#End Region
 
 #Region " Toolbar Button Dependent Methods "
 

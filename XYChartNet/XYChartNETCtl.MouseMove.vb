@@ -3,14 +3,6 @@ Option Explicit On
 Partial Public Class XYChartNETCtl
     Inherits System.Windows.Forms.UserControl
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
-#Region "Event declarations"
-
-#End Region
-
 #Region "Member declarations"
     Private Const TRIALNET_REGKEY As String = "SOFTWARE\RenlaNex\XYChartNETT"
     Private Const TRIALNET_VERSION_VALUE As String = "Version"

@@ -57,10 +57,6 @@ Partial Public Class XYChartNETCtl
     Private YScalePanStarted As Boolean
 #End Region
 
-#Region "Synchronisation/Pan"
-    'used for synchronising and/or Panning
-#End Region
-
     'To allow scroll
     Private bManualSetScrollValue As Boolean
 

@@ -13,16 +13,6 @@ Partial Public Class XYChartNETCtl
     Private Const cNUMERICAUTOFORMAT As String = "(Auto)"
 #End Region
 
-#Region "VARIABLES"
-
-    'structures holding key chart information
-
-    'graphic objects
-
-    'Error Handling
-
-#End Region
-
     '*******************************************************************
     'FUNCTION: CalcYScaleWidthLinear
     'CREATION: 07/15/04

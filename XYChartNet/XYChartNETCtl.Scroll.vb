@@ -4,19 +4,6 @@ Option Explicit On
 Partial Public Class XYChartNETCtl
 	Inherits System.Windows.Forms.UserControl
 
-#Region "Events"
-#End Region
-
-#Region "Form Variables/Constants"
-
-#Region "Define scroll bar factors to handle doubles"
-#End Region
-
-#End Region
-
-#Region "Sub-components"
-#End Region
-
 #Region "SetScalesWithNewMinMax"
     ''' <summary>
     ''' Pushes MinX/MaxX and MinY/MaxY into every scale, then sets the scrollbar range, position and

@@ -419,14 +419,6 @@ Public Class C_Line
 
 #End Region
 
-#Region " Misc Variables"
-
-#Region " Toolbar"
-
-#End Region
-
-#End Region
-
 #Region " Scrolling Plot Routines"
 
     ''' <summary>
