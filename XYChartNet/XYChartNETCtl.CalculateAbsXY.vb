@@ -438,7 +438,7 @@ Partial Public Class XYChartNETCtl
             bToolbarButtonClicked = True
 
             Select Case toolbarButtonIdx
-                Case 0
+                Case TOOLBAR_CROSSHAIRS_INDEX
                     ZoomSelect = False
                     ZoomOutAllSelect = False
                     PanSelect = False
@@ -475,7 +475,7 @@ Partial Public Class XYChartNETCtl
                     m_Toolbar.Buttons.SetButtonPressedState(CrosshairsSelect, ZoomSelect, ZoomOutAllSelect, PanSelect)
                     UpdateToolbarImage()
                     Me.Invalidate()
-                Case 1
+                Case TOOLBAR_ZOOMINOUT_INDEX
                     PanSelect = False
                     ZoomOutAllSelect = False
                     'Select the zoom button
@@ -498,9 +498,9 @@ Partial Public Class XYChartNETCtl
                     m_Toolbar.Buttons.SetButtonPressedState(CrosshairsSelect, ZoomSelect, ZoomOutAllSelect, PanSelect)
                     UpdateToolbarImage()
                     Me.Invalidate()
-                Case 2
+                Case TOOLBAR_ZOOMOUTALL_INDEX
                     SetToolbarZoomOutAll()
-                Case 3
+                Case TOOLBAR_PAN_INDEX
                     'Select the pan button
                     If m_Toolbar.Buttons.PanEnabled Then
                         ZoomSelect = False
@@ -521,23 +521,23 @@ Partial Public Class XYChartNETCtl
                         UpdateToolbarImage()
                         Me.Invalidate()
                     End If
-                Case 4
+                Case TOOLBAR_SAVEIMAGE_INDEX
                     ' The event is always raised first. The override flag then decides whether the
                     ' built-in action runs. Page setup and print preview have no override.
                     RaiseEvent SaveImageButtonSelected()
                     If Not (m_OverrideSaveImageButton) Then SaveImageSelected()
-                Case 5
+                Case TOOLBAR_EXPORTDATA_INDEX
                     RaiseEvent ExportDataButtonSelected()
                     If Not (m_OverrideExportDataButton) Then
                         ExportChartData()
                     End If
-                Case 6
+                Case TOOLBAR_PAGESETUP_INDEX
                     RaiseEvent PageSetupButtonSelected()
                     PageSetup()
-                Case 7
+                Case TOOLBAR_PRINTPREVIEW_INDEX
                     RaiseEvent PrintPreviewButtonSelected()
                     PrintPreview()
-                Case 8
+                Case TOOLBAR_PRINTCHART_INDEX
                     RaiseEvent PrintButtonSelected()
                     If Not (m_OverridePrintButton) Then
                         PrintChart()

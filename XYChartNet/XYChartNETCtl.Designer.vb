@@ -118,7 +118,7 @@ Partial Public Class XYChartNETCtl
     ''' <summary>
     ''' The bound of 8 gives nine entries, indexed 0 to 8.
     ''' </summary>
-    Private ToolbarButtonVisible(8) As Boolean
+    Private ToolbarButtonVisible(TOOLBAR_UBOUND_INDEX) As Boolean
     Private ToolbarHoverTimer As New Timer
 
     ''' <summary>

@@ -489,16 +489,16 @@ ShowImage:
                     gGraphics.FillRectangle(gMySolidBrush, gMyRectangle)
 
                     'The following are references to the left and top side of the first button
-                    nButtonLeft = .Left + 4 'Refer to first button
-                    nButtonTop = .Top + 4
+                    nButtonLeft = .Left + TOOLBAR_BUTTON_PAD 'Refer to first button
+                    nButtonTop = .Top + TOOLBAR_BUTTON_PAD
 
                     'Note that nBtnLeftIncrement and nBtnTopIncrement set the next button after adding an image
                     Select Case .Dock
                         Case PositionOptions.poTop, PositionOptions.poBottom
                             nBtnTopIncrement = 0
-                            nBtnLeftIncrement = 24
+                            nBtnLeftIncrement = TOOLBAR_BUTTON_WIDTH
                         Case PositionOptions.poLeft, PositionOptions.poRight
-                            nBtnTopIncrement = 24
+                            nBtnTopIncrement = TOOLBAR_BUTTON_HEIGHT
                             nBtnLeftIncrement = 0
                     End Select
 
@@ -522,11 +522,11 @@ ShowImage:
                                     .Width = 2
                                     .DashStyle = DashStyle.Solid
                                 End With
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft - 4, nButtonTop + 24 - 4 - 1)
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop - 4 + 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1)
                                 gMyPen.Color = clrLighter
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop + 24 - 4 - 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
-                                gGraphics.DrawLine(gMyPen, nButtonLeft + 24 - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
 
                             Else
                                 gGraphics.DrawImage(gCrosshairs, nButtonLeft, nButtonTop)
@@ -549,11 +549,11 @@ ShowImage:
                                     .Width = 2
                                     .DashStyle = DashStyle.Solid
                                 End With
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft - 4, nButtonTop + 24 - 4 - 1)
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop - 4 + 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1)
                                 gMyPen.Color = clrLighter
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop + 24 - 4 - 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
-                                gGraphics.DrawLine(gMyPen, nButtonLeft + 24 - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
 
                             Else
                                 gGraphics.DrawImage(gZoom, nButtonLeft, nButtonTop)
@@ -573,11 +573,11 @@ ShowImage:
                                     .Width = 2
                                     .DashStyle = DashStyle.Solid
                                 End With
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft - 4, nButtonTop + 24 - 4 - 1)
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop - 4 + 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1)
                                 gMyPen.Color = clrLighter
-                                gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop + 24 - 4 - 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
-                                gGraphics.DrawLine(gMyPen, nButtonLeft + 24 - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                gGraphics.DrawLine(gMyPen, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
 
                             Else
                                 gGraphics.DrawImage(gZoomOutAll, nButtonLeft, nButtonTop)
@@ -602,11 +602,11 @@ ShowImage:
                                         .Width = 2
                                         .DashStyle = DashStyle.Solid
                                     End With
-                                    gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft - 4, nButtonTop + 24 - 4 - 1)
-                                    gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop - 4 + 1)
+                                    gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                    gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1)
                                     gMyPen.Color = clrLighter
-                                    gGraphics.DrawLine(gMyPen, nButtonLeft - 4, nButtonTop + 24 - 4 - 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
-                                    gGraphics.DrawLine(gMyPen, nButtonLeft + 24 - 4, nButtonTop - 4 + 1, nButtonLeft + 24 - 4, nButtonTop + 24 - 4 - 1)
+                                    gGraphics.DrawLine(gMyPen, nButtonLeft - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
+                                    gGraphics.DrawLine(gMyPen, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop - TOOLBAR_BUTTON_PAD + 1, nButtonLeft + TOOLBAR_BUTTON_WIDTH - TOOLBAR_BUTTON_PAD, nButtonTop + TOOLBAR_BUTTON_HEIGHT - TOOLBAR_BUTTON_PAD - 1)
                                 Else
                                     gGraphics.DrawImage(gPan, nButtonLeft, nButtonTop)
                                 End If

@@ -185,29 +185,29 @@ Partial Public Class XYChartNETCtl
                             ' The toolbar takes a 24-pixel band on its docked side, and only
                             ' that side's tb value is nonzero. The arguments run left, width,
                             ' top, height.
-                            m_Toolbar.SetToolbarLocation(0, gCCWidth, 0, 24)
-                            tbTop = 24
+                            m_Toolbar.SetToolbarLocation(0, gCCWidth, 0, TOOLBAR_BUTTON_HEIGHT)
+                            tbTop = TOOLBAR_BUTTON_HEIGHT
                         Case PositionOptions.poLeft
-                            m_Toolbar.SetToolbarLocation(0, 24, 0, gCCHeight)
-                            tbLeft = 24
+                            m_Toolbar.SetToolbarLocation(0, TOOLBAR_BUTTON_WIDTH, 0, gCCHeight)
+                            tbLeft = TOOLBAR_BUTTON_WIDTH
                         Case PositionOptions.poRight
-                            m_Toolbar.SetToolbarLocation(gCCWidth - 24, 24, 0, gCCHeight)
-                            tbRight = 24
+                            m_Toolbar.SetToolbarLocation(gCCWidth - TOOLBAR_BUTTON_WIDTH, TOOLBAR_BUTTON_WIDTH, 0, gCCHeight)
+                            tbRight = TOOLBAR_BUTTON_WIDTH
                         Case PositionOptions.poBottom
-                            m_Toolbar.SetToolbarLocation(0, gCCWidth, gCCHeight - 24, 24)
-                            tbBottom = 24
+                            m_Toolbar.SetToolbarLocation(0, gCCWidth, gCCHeight - TOOLBAR_BUTTON_HEIGHT, TOOLBAR_BUTTON_HEIGHT)
+                            tbBottom = TOOLBAR_BUTTON_HEIGHT
                     End Select
                     With .Buttons
                         ' Slots 1 and 2 both follow ZoomVisible.
-                        ToolbarButtonVisible(0) = .CrosshairsVisible
-                        ToolbarButtonVisible(1) = .ZoomVisible
-                        ToolbarButtonVisible(2) = .ZoomVisible
-                        ToolbarButtonVisible(3) = .PanVisible
-                        ToolbarButtonVisible(4) = .SaveImageVisible
-                        ToolbarButtonVisible(5) = .ExportDataVisible
-                        ToolbarButtonVisible(6) = .PageSetupVisible
-                        ToolbarButtonVisible(7) = .PrintPreviewVisible
-                        ToolbarButtonVisible(8) = .PrintVisible
+                        ToolbarButtonVisible(TOOLBAR_CROSSHAIRS_INDEX) = .CrosshairsVisible
+                        ToolbarButtonVisible(TOOLBAR_ZOOMINOUT_INDEX) = .ZoomVisible
+                        ToolbarButtonVisible(TOOLBAR_ZOOMOUTALL_INDEX) = .ZoomVisible
+                        ToolbarButtonVisible(TOOLBAR_PAN_INDEX) = .PanVisible
+                        ToolbarButtonVisible(TOOLBAR_SAVEIMAGE_INDEX) = .SaveImageVisible
+                        ToolbarButtonVisible(TOOLBAR_EXPORTDATA_INDEX) = .ExportDataVisible
+                        ToolbarButtonVisible(TOOLBAR_PAGESETUP_INDEX) = .PageSetupVisible
+                        ToolbarButtonVisible(TOOLBAR_PRINTPREVIEW_INDEX) = .PrintPreviewVisible
+                        ToolbarButtonVisible(TOOLBAR_PRINTCHART_INDEX) = .PrintVisible
                     End With
                 End If
             End With

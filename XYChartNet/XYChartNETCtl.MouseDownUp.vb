@@ -103,17 +103,17 @@ Partial Public Class XYChartNETCtl
                             Case PositionOptions.poTop, PositionOptions.poBottom
                                 ' Each button slot is 24 pixels. Only the part of the toolbar
                                 ' covered by buttons counts as a toolbar hit.
-                                If XPosInUC < .Left + 24 * .Buttons.GetCount() Then
+                                If XPosInUC < .Left + TOOLBAR_BUTTON_WIDTH * .Buttons.GetCount() Then
                                     bInToolbarArea = True
                                     ' The slot is counted from the control's edge. For example, x
                                     ' 50 gives Ceiling(50 / 24) - 1 = 2, the third slot, and x 48
                                     ' gives slot 1.
-                                    ToolbarPosIndex = CInt(Math.Ceiling(XPosInUC / 24)) - 1
+                                    ToolbarPosIndex = CInt(Math.Ceiling(XPosInUC / TOOLBAR_BUTTON_WIDTH)) - 1
                                 End If
                             Case PositionOptions.poLeft, PositionOptions.poRight
-                                If YPosInUC < .Top + 24 * .Buttons.GetCount() Then
+                                If YPosInUC < .Top + TOOLBAR_BUTTON_HEIGHT * .Buttons.GetCount() Then
                                     bInToolbarArea = True
-                                    ToolbarPosIndex = CInt(Math.Ceiling(YPosInUC / 24)) - 1
+                                    ToolbarPosIndex = CInt(Math.Ceiling(YPosInUC / TOOLBAR_BUTTON_HEIGHT)) - 1
                                 End If
                         End Select
                         If bInToolbarArea Then
@@ -121,7 +121,7 @@ Partial Public Class XYChartNETCtl
                             ' to one of the nine button indexes by skipping hidden ones. If no
                             ' visible button matches, ToolbarButtonIndex keeps its previous value.
                             intVisibleCount = 0
-                            For i = 0 To 8
+                            For i = 0 To TOOLBAR_UBOUND_INDEX
                                 If ToolbarButtonVisible(i) Then
                                     If intVisibleCount = ToolbarPosIndex Then
                                         ToolbarButtonIndex = i
@@ -310,19 +310,19 @@ Partial Public Class XYChartNETCtl
                     If .Visible AndAlso (XPosInUC > .Left + 1 And XPosInUC < .Left + .Width - 1 And YPosInUC > .Top + 1 And YPosInUC < .Top + .Height - 1) Then
                         Select Case .Dock
                             Case PositionOptions.poTop, PositionOptions.poBottom
-                                If XPosInUC < .Left + 24 * .Buttons.GetCount() Then
+                                If XPosInUC < .Left + TOOLBAR_BUTTON_WIDTH * .Buttons.GetCount() Then
                                     bInToolbarArea = True
-                                    ToolbarPosIndex = CInt(Math.Ceiling(XPosInUC / 24)) - 1
+                                    ToolbarPosIndex = CInt(Math.Ceiling(XPosInUC / TOOLBAR_BUTTON_WIDTH)) - 1
                                 End If
                             Case PositionOptions.poLeft, PositionOptions.poRight
-                                If YPosInUC < .Top + 24 * .Buttons.GetCount() Then
+                                If YPosInUC < .Top + TOOLBAR_BUTTON_HEIGHT * .Buttons.GetCount() Then
                                     bInToolbarArea = True
-                                    ToolbarPosIndex = CInt(Math.Ceiling(YPosInUC / 24)) - 1
+                                    ToolbarPosIndex = CInt(Math.Ceiling(YPosInUC / TOOLBAR_BUTTON_HEIGHT)) - 1
                                 End If
                         End Select
                         If bInToolbarArea Then
                             intVisibleCount = 0
-                            For i = 0 To 8
+                            For i = 0 To TOOLBAR_UBOUND_INDEX
                                 If ToolbarButtonVisible(i) Then
                                     If intVisibleCount = ToolbarPosIndex Then
                                         ToolbarButtonIndex = i

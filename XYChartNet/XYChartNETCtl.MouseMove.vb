@@ -142,21 +142,21 @@ Partial Public Class XYChartNETCtl
                             Case PositionOptions.poTop, PositionOptions.poBottom
                                 ' Each toolbar button is 24 px long. For example, X = 50 gives
                                 ' Ceiling(50 / 24) - 1 = 2.
-                                If (XPosInUC < .Left + (24 * (.Buttons.GetCount))) Then
+                                If (XPosInUC < .Left + (TOOLBAR_BUTTON_WIDTH * (.Buttons.GetCount))) Then
                                     bInToolbarArea = True
-                                    ToolbarPosIndex = CInt(Math.Ceiling(XPosInUC / 24)) - 1
+                                    ToolbarPosIndex = CInt(Math.Ceiling(XPosInUC / TOOLBAR_BUTTON_WIDTH)) - 1
                                 End If
                             Case PositionOptions.poLeft, PositionOptions.poRight
-                                If (YPosInUC < .Top + (24 * (.Buttons.GetCount))) Then
+                                If (YPosInUC < .Top + (TOOLBAR_BUTTON_HEIGHT * (.Buttons.GetCount))) Then
                                     bInToolbarArea = True
-                                    ToolbarPosIndex = CInt(Math.Ceiling(YPosInUC / 24)) - 1
+                                    ToolbarPosIndex = CInt(Math.Ceiling(YPosInUC / TOOLBAR_BUTTON_HEIGHT)) - 1
                                 End If
                         End Select
                         If (bInToolbarArea) Then
                             ' ToolbarPosIndex counts only visible buttons. This loop maps it back
                             ' to one of the 9 button slots by skipping hidden ones.
                             iColumnIndex = 0
-                            For iLoop = 0 To 8
+                            For iLoop = 0 To TOOLBAR_UBOUND_INDEX
                                 If (ToolbarButtonVisible(iLoop)) Then
                                     If (iColumnIndex = ToolbarPosIndex) Then
                                         ToolbarButtonIndex = iLoop

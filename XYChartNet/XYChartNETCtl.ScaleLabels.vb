@@ -608,40 +608,40 @@ Partial Public Class XYChartNETCtl
             ' Buttons 0 to 3 are toggles that can be pressed, and only Pan can be disabled.
             ' Buttons 4 to 8 are plain actions.
             Select Case ToolbarButtonIndex
-                Case 0
+                Case TOOLBAR_CROSSHAIRS_INDEX
                     ToolTipText = .CrosshairsToolTipText
                     Pressed = .CrosshairsPressed
                     bToolPressable = True
                     ToolbarButtonImage = gCrosshairs
-                Case 1
+                Case TOOLBAR_ZOOMINOUT_INDEX
                     ToolTipText = .ZoomInOutToolTipText
                     Pressed = .ZoomInOutPressed
                     bToolPressable = True
                     ToolbarButtonImage = gZoom
-                Case 2
+                Case TOOLBAR_ZOOMOUTALL_INDEX
                     ToolTipText = .ZoomOutAllToolTipText
                     Pressed = .ZoomOutAllPressed
                     bToolPressable = True
                     ToolbarButtonImage = gZoomOutAll
-                Case 3
+                Case TOOLBAR_PAN_INDEX
                     ToolTipText = .PanToolTipText
                     Pressed = .PanPressed
                     bToolPressable = True
                     Enabled = .PanEnabled
                     ToolbarButtonImage = gPan
-                Case 4
+                Case TOOLBAR_SAVEIMAGE_INDEX
                     ToolTipText = .SaveImageToolTipText
                     ToolbarButtonImage = gSaveImage
-                Case 5
+                Case TOOLBAR_EXPORTDATA_INDEX
                     ToolTipText = .ExportDataToolTipText
                     ToolbarButtonImage = gExportData
-                Case 6
+                Case TOOLBAR_PAGESETUP_INDEX
                     ToolTipText = .PageSetupToolTipText
                     ToolbarButtonImage = gPageSetup
-                Case 7
+                Case TOOLBAR_PRINTPREVIEW_INDEX
                     ToolTipText = .PrintPreviewToolTipText
                     ToolbarButtonImage = gPrintPreview
-                Case 8
+                Case TOOLBAR_PRINTCHART_INDEX
                     ToolTipText = .PrintToolTipText
                     ToolbarButtonImage = gPrintChart
             End Select
@@ -656,23 +656,23 @@ Partial Public Class XYChartNETCtl
             Select Case .Dock
                 Case PositionOptions.poTop
                     ToolbarTop = .Top
-                    ToolbarLeft = .Left + (24 * ToolbarPosIndex)
+                    ToolbarLeft = .Left + (TOOLBAR_BUTTON_WIDTH * ToolbarPosIndex)
                     ToolbarLeft2 = ToolbarLeft
                     ToolbarTop2 = ToolbarTop + .Height + 6
                 Case PositionOptions.poBottom
                     ToolbarTop = .Top
-                    ToolbarLeft = .Left + (24 * ToolbarPosIndex)
+                    ToolbarLeft = .Left + (TOOLBAR_BUTTON_WIDTH * ToolbarPosIndex)
                     ToolbarLeft2 = ToolbarLeft
                     ' The tooltip box is font height + 6 tall, so this leaves a 3 pixel gap above
                     ' the toolbar.
                     ToolbarTop2 = .Top - gTooltipFont.Height - 3 - 6
                 Case PositionOptions.poLeft
-                    ToolbarTop = .Top + (24 * ToolbarPosIndex)
+                    ToolbarTop = .Top + (TOOLBAR_BUTTON_HEIGHT * ToolbarPosIndex)
                     ToolbarLeft = .Left
                     ToolbarLeft2 = ToolbarLeft + .Width + 3
                     ToolbarTop2 = ToolbarTop
                 Case PositionOptions.poRight
-                    ToolbarTop = .Top + (24 * ToolbarPosIndex)
+                    ToolbarTop = .Top + (TOOLBAR_BUTTON_HEIGHT * ToolbarPosIndex)
                     ToolbarLeft = .Left
                     ' The tooltip box is ToolTipW + 6 wide, so this leaves a 3 pixel gap to the
                     ' left of the toolbar.
@@ -718,9 +718,9 @@ Partial Public Class XYChartNETCtl
                 ' A button that is not pressed draws its image 1 pixel down and right of the
                 ' pressed position, at 5 instead of 4.
                 If Pressed Then
-                    mainCtrl.Graphics.DrawImage(ToolbarButtonImage, (ToolbarLeft + 4), (ToolbarTop + 4))
+                    mainCtrl.Graphics.DrawImage(ToolbarButtonImage, (ToolbarLeft + TOOLBAR_BUTTON_PAD), (ToolbarTop + TOOLBAR_BUTTON_PAD))
                 Else
-                    mainCtrl.Graphics.DrawImage(ToolbarButtonImage, (ToolbarLeft + 4 + 1), (ToolbarTop + 4 + 1))
+                    mainCtrl.Graphics.DrawImage(ToolbarButtonImage, (ToolbarLeft + TOOLBAR_BUTTON_PAD + 1), (ToolbarTop + TOOLBAR_BUTTON_PAD + 1))
                 End If
             Else
                 mainCtrl.Graphics.DrawRectangle(gMyPen, gMyRectangle)
